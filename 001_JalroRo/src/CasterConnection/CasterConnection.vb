@@ -1,0 +1,3 @@
+Namespace CasterConnection
+Public Delegate Sub Connloose(ByVal Sender As Object)
+End Namespace

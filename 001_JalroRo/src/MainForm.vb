@@ -1,0 +1,601 @@
+Imports JalroRo.DirectIP
+Imports System.IO
+Imports System.IO.Ports
+Imports System.Threading
+Imports Microsoft.Win32
+
+Partial Public Class MainForm
+
+    Private Sub Button6Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Select Case button6.Text
+            Case "Connect"
+                ' Reconnection settings go in before the address. The input fields are locked only
+                ' when Connect succeeds, so a failed attempt leaves them editable.
+                Strm2.SetReconnParameter(textBox12.Text, textBox11.Text)
+                If Strm2.SetIpAndOther(textBox16.Text, textBox15.Text, textBox13.Text, textBox14.Text) Then
+                    If Strm2.Connect Then
+                        textBox11.Enabled = False
+                        textBox12.Enabled = False
+                        textBox13.Enabled = False
+                        textBox14.Enabled = False
+                        textBox15.Enabled = False
+                        textBox16.Enabled = False
+                        comboBox6.Enabled = False
+                        button6.Text = "Close"
+                        Log = Log & "- Caster 2 connection : Ok " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                        label45.Enabled = True
+                        label45.Text = "Caster 2: sending data"
+                    Else
+                        MsgBox("Connection Error...", MsgBoxStyle.Critical, Pname)
+                    End If
+                End If
+            Case "Close"
+                textBox11.Enabled = True
+                textBox12.Enabled = True
+                textBox13.Enabled = True
+                textBox14.Enabled = True
+                textBox15.Enabled = True
+                textBox16.Enabled = True
+                comboBox6.Enabled = True
+                ' The fields are re-enabled before the stream is closed, so a throwing close still
+                ' leaves them editable.
+                Strm2.CloseConnection()
+                button6.Text = "Connect"
+                Log = Log & "- Caster 2 connection : close " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                label45.Enabled = False
+                label45.Text = "Caster 2: "
+        End Select
+    End Sub
+
+
+    Private Sub Button8Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        SaveConfig()
+    End Sub
+
+
+    Private Sub Button7Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim form As New Form2
+        form.Show()
+    End Sub
+
+    Private Sub Button9Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        ' Start/Close DIP 1
+
+        Select Case button9.Text
+
+            Case "Start"
+
+                ' Each start builds a new instance, so the handlers attach to a fresh object and
+                ' the closed one keeps none.
+                Dip1 = New DirectIP.DirectIP
+
+                ' Attacher les events
+                AddHandler Dip1.NewConn, AddressOf Me.Dip1NewConn
+                AddHandler Dip1.ArData, AddressOf Me.Dip1ArriveData
+                AddHandler Dip1.Clost, AddressOf Dip1clost
+
+                ' Check if extra corrections is checked
+
+                If comboBox13.SelectedIndex > 0 Then
+                    Extracorr.ProvName = Pname
+                    Extracorr.Baud = 38400
+                    Extracorr.PortName = "COM3"
+                    Extracorr.TmrInterval = 20
+                    Extracorr.Usr = "YOUR_USER"
+                    Extracorr.Pwd = "YOUR_PASSWORD"
+                    Extracorr.Port = "2101"
+                    Extracorr.IpAdr = "products.igs-ip.net"
+                    If comboBox13.SelectedIndex = 1 Then Extracorr.SrcTc = "Nothing;RTCM3EPH01"
+                    If comboBox13.SelectedIndex = 2 Then Extracorr.SrcTc = "Nothing;RTCM3EPH"
+                    If comboBox13.SelectedIndex = 3 Then
+                        MsgBox("Not available yet", MsgBoxStyle.Critical, Pname)
+                    End If
+                    If Not Extracorr.Start() Then
+                        MsgBox("Can't open extra corrections source !", MsgBoxStyle.Critical, Pname)
+                        ' Resetting to index 0 marks extra corrections as off after a failed
+                        ' start.
+                        comboBox13.SelectedIndex = 0
+                    End If
+                End If
+                With Dip1
+                    ' CInt throws on a non-numeric entry before anything is started.
+                    .SetMaxCon = CInt(comboBox8.Text)
+                    .Start(textBox17.Text, True)
+                    ' channel and NtripOnly are set only after Start returns.
+                    .channel = "DIP1"
+                    .NtripOnly = checkBox10.Checked
+                End With
+                button9.Text = "Close"
+                textBox17.Enabled = False
+                checkBox3.Enabled = False
+                comboBox8.Enabled = False
+                checkBox10.Enabled = False
+                comboBox13.Enabled = False
+                ' The startup code can call this handler with the form itself as sender;
+                ' Form.ToString gives the type name plus ", Text: " and the caption, so that call
+                ' writes no log line. Renaming the form's caption or namespace breaks this match.
+                If sender.ToString <> "JalroRo.MainForm, Text: UTLS-Server" Then Log = Log & "- Direct IP ch.1 open : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                label46.Enabled = True
+
+                Dim Xp1 As New JalroRo.XPFireWall
+                ' Opens the listening TCP port in the Windows firewall for every scope, under the
+                ' product name.
+                Xp1.SetPort(XPFireWall.Protocol.TCP, CInt(textBox17.Text), XPFireWall.Mode.Enable, XPFireWall.Scope.All, Application.ProductName)
+
+                WbReset.channel1Status = True
+                Chk1.IPadr = IPM.GetPrivateIP()
+                Chk1.Port = textBox17.Text
+                Chk1.divider = 30
+                Chk1.start()
+
+            Case "Close"
+
+                Chk1.Arret()
+                ' CloseExtra runs even when extra corrections were never started.
+                Extracorr.CloseExtra()
+                Dip1.CloseAll()
+
+                ' Button23Click reports the channel as "Not enabled" by testing this reference for
+                ' Nothing, so it must be cleared after CloseAll.
+                Dip1 = Nothing
+
+                button9.Text = "Start"
+                textBox17.Enabled = True
+                checkBox3.Enabled = True
+                comboBox8.Enabled = True
+                checkBox10.Enabled = True
+
+                If sender.ToString <> "JalroRo.MainForm, Text: UTLS-Server" Then Log = Log & "- Direct IP ch.1 close : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                label46.Enabled = False
+                WbReset.channel1Status = False
+
+        End Select
+
+    End Sub
+
+    Private Sub Button10Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        ' Start/Close DIP2
+
+        Select Case button10.Text
+
+            Case "Start"
+
+                Dip2 = New DirectIP.DirectIP
+
+                ' Attacher les events
+                AddHandler Dip2.NewConn, AddressOf Me.Dip2NewConn
+                AddHandler Dip2.ArData, AddressOf Me.Dip2ArriveData
+                AddHandler Dip2.Clost, AddressOf Dip2clost
+
+                With Dip2
+                    .SetMaxCon = CInt(comboBox11.Text)
+                    .Start(textBox18.Text, True)
+                    .channel = "DIP2"
+                    .NtripOnly = checkBox11.Checked
+                End With
+                button10.Text = "Close"
+                textBox18.Enabled = False
+                checkBox4.Enabled = False
+                comboBox11.Enabled = False
+                checkBox11.Enabled = False
+                If sender.ToString <> "JalroRo.MainForm, Text: UTLS-Server" Then Log = Log & "- Direct IP ch.2 open : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                label47.Enabled = True
+
+                Dim Xp1 As New JalroRo.XPFireWall
+                Xp1.SetPort(XPFireWall.Protocol.TCP, CInt(textBox18.Text), XPFireWall.Mode.Enable, XPFireWall.Scope.All, Application.ProductName)
+
+                WbReset.channel2Status = True
+                Chk2.IPadr = IPM.GetPrivateIP()
+                Chk2.Port = textBox18.Text
+                Chk2.divider = 31
+                Chk2.start()
+
+            Case "Close"
+
+                Chk2.Arret()
+
+                Dip2.CloseAll()
+
+
+                Dip2 = Nothing
+
+                button10.Text = "Start"
+                textBox18.Enabled = True
+                checkBox4.Enabled = True
+                comboBox11.Enabled = True
+                checkBox11.Enabled = True
+                If sender.ToString <> "JalroRo.MainForm, Text: UTLS-Server" Then Log = Log & "- Direct IP ch.2 close : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                label47.Enabled = False
+                WbReset.channel2Status = False
+        End Select
+    End Sub
+
+    Private Sub Button11Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim ch1 As Boolean = True
+        Dim ch2 As Boolean = False
+
+        ' The command is upper-cased before it is sent. It is added to the history list after
+        ' every send, so repeated commands appear more than once.
+        comboBox12.Text = comboBox12.Text.ToUpper
+
+        Select Case radioButton1.Checked
+            ' The case values are the variables ch2 (False) and ch1 (True), so an unchecked
+            ' radioButton1 selects channel 2 and a checked one selects channel 1.
+            Case ch2
+                If serialPort2.IsOpen Then
+                    serialPort2.Write(comboBox12.Text & vbCrLf)
+                    comboBox12.Items.Add(comboBox12.Text)
+                Else
+                    MsgBox("Channel 2 serial port" & vbNewLine & "is close", MsgBoxStyle.Critical, Pname)
+                End If
+            Case ch1
+                If serialPort1.IsOpen Then
+                    serialPort1.Write(comboBox12.Text & vbCrLf)
+                    comboBox12.Items.Add(comboBox12.Text)
+                Else
+                    MsgBox("Channel 1 serial port" & vbNewLine & "is close", MsgBoxStyle.Critical, Pname)
+                End If
+        End Select
+
+    End Sub
+
+
+    Private Sub Button12Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        textBox19.Text = ""
+    End Sub
+
+
+    Private Sub Button13Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Select Case button13.Text
+            Case "Start"
+
+                Miror = New DirectIP.DirectIP
+
+                ' Attacher les events
+                AddHandler Miror.NewConn, AddressOf Me.MirorNewConn
+                AddHandler Miror.ArData, AddressOf Me.MirorArriveData
+                AddHandler Miror.Clost, AddressOf Mirorclost
+
+                Miror.SetMaxCon = CInt(numericUpDown1.Text)
+                ' This is a Master Server : no auth
+                Miror.IsMirror = False
+                Miror.Start(textBox21.Text, False)
+                button13.Text = "Close"
+                textBox21.Enabled = False
+                Log = Log & "- Miror function open : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                numericUpDown1.Enabled = False
+
+                Dim Xp1 As New JalroRo.XPFireWall
+                Xp1.SetPort(XPFireWall.Protocol.TCP, CInt(textBox21.Text), XPFireWall.Mode.Enable, XPFireWall.Scope.All, Application.ProductName)
+
+                WbReset.MirrorStatus = True
+                CtrlChk(3)
+            Case "Close"
+                Miror.CloseAll()
+                Miror = Nothing
+                button13.Text = "Start"
+                textBox21.Enabled = True
+                numericUpDown1.Enabled = True
+                Log = Log & "- Miror function closed : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                WbReset.MirrorStatus = False
+                Kill("UtlsCtrl")
+        End Select
+    End Sub
+
+
+    Private Sub Button14Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim result As New MsgBoxResult
+        Dim StrLink As String
+        result = MsgBox("Before registering UTLS-SERVER" & vbNewLine & "Pls check if your navigator accept cookies", MsgBoxStyle.OkCancel, Pname)
+        If result = MsgBoxResult.Cancel Then Exit Sub
+
+        Dim StrPayC As String
+        StrPayC = My.Computer.Info.InstalledUICulture.Name
+        ' Drops the language prefix of the culture name, so "fr-FR" gives "FR" for the page
+        ' language. This assumes an "ll-CC" name; a name shorter than three characters makes
+        ' Remove throw.
+        StrPayC = StrPayC.Remove(0, 3)
+        ' The item name carries the value from GetDriveSerial, and lc carries the region code
+        ' derived above.
+        Process.Start("https://www.paypal.com/xclick/business=billing@shop.example&item_name=UtlsServer Serial : " & GetDriveSerial() & "&amount=350.00&name=PayPal&no_shipping=2&return=http://www.shop.example/Inter/UTLS-ACC.html&cancel_return=http://www.shop.example/Inter/UtNak.html&no_note=1&currency_code=EUR&bn=PP-BuyNowBF&lc=" & StrPayC)
+
+        timer2.Enabled = True
+        StrLink = Environment.GetFolderPath(Environment.SpecialFolder.Cookies)
+    End Sub
+
+
+    Private Sub Button16Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim FileCmd As String
+        Dim SrLec As FileStream
+        Dim Sr As StreamReader
+        Dim Sp As SerialPort
+        Dim DelayCmd As Long = 0
+        Dim Cnt As Integer = 0
+
+        openFileDialog1.FileName = ""
+        openFileDialog1.Filter = "Utls cmd files (*.ucm)|*.ucm|All files|*.*"
+        openFileDialog1.ShowDialog()
+        FileCmd = openFileDialog1.FileName
+
+        ' A cancelled dialog leaves FileName empty.
+        If FileCmd = "" Then Return
+
+        ' Open file 
+        SrLec = New FileStream(FileCmd, FileMode.Open, FileAccess.Read)
+        Sr = New StreamReader(SrLec)
+
+        ' Check port status
+        Sp = serialPort1
+
+        ' The selected channel must also be open; otherwise the file is closed before leaving. The
+        ' serialPort1 default assigned above is never written to when neither branch matches.
+        If radioButton1.Checked And serialPort1.IsOpen Then
+            Sp = serialPort1
+        ElseIf radioButton2.Checked And serialPort2.IsOpen Then
+            Sp = serialPort2
+        Else
+            MsgBox("selected serial port" & vbNewLine & "must be open !", MsgBoxStyle.Critical, Pname)
+            Sr.Close()
+            Sr.Dispose()
+            SrLec.Close()
+            SrLec.Dispose()
+            Exit Sub
+        End If
+
+        FileCmd = Sr.ReadToEnd
+        Sr.Close()
+        Sr.Dispose()
+        SrLec.Close()
+        SrLec.Dispose()
+
+        ' Treat CR erase it
+
+        FileCmd = FileCmd.Replace(Chr(13), "")
+
+        Dim ListCmd() As String = FileCmd.Split(Chr(10))
+        Dim ListParam() As String
+        Dim Frm As New Form3
+        Dim F4 As Form4
+
+        ' MxPro counts every element except the first, including directive lines and the empty
+        ' last element.
+        Frm.MxPro = ListCmd.GetUpperBound(0)
+
+        Frm.Show()
+
+
+        ' Boucle
+
+        For Cnt = 0 To ListCmd.GetUpperBound(0) - 1
+            ' The whole script runs on the UI thread with Sleep between sends, so DoEvents keeps
+            ' the progress form painted.
+            Application.DoEvents()
+            ' A line containing $UTCMD is a directive for this loop and is never written to the
+            ' port. Its fields are comma-separated, as in "$UTCMD,PSE,500"; a directive with no
+            ' second field throws on ListParam(1).
+            If ListCmd(Cnt).Contains("$UTCMD") Then
+                ListParam = ListCmd(Cnt).Split(Chr(44))
+                Select Case ListParam(1)
+                    Case "PSE" ' Pause specieid in the file
+                        ' The pause is in milliseconds and stays in force for every later command
+                        ' until the next PSE line. A value above Int32.MaxValue overflows at CInt
+                        ' on the Sleep.
+                        DelayCmd = CLng(ListParam(2))
+                    Case "PARAM" ' Need parameter 
+                        F4 = New Form4
+                        ' The line after a PARAM directive is the default command. The dialog may
+                        ' replace it before the loop reaches it, and it is then sent as an
+                        ' ordinary line.
+                        F4.NewCmd = ListCmd(Cnt + 1)
+                        F4.Create(ListCmd(Cnt)) ' Create windows
+                        F4.ShowDialog() ' Display it and get result
+                        ' Must apply modif
+                        If F4.UseDflt = False Then
+                            ListCmd(Cnt + 1) = F4.NewCmd
+                        End If
+                End Select
+
+            Else
+                ' Send data in the buffer of the flux
+                Sp.Write(ListCmd(Cnt) & vbCrLf)
+                ' Sent commands are echoed into the serial receive buffer as if they had been
+                ' received.
+                DataRecSerial = DataRecSerial & ListCmd(Cnt) & vbCrLf
+                Thread.Sleep(CInt(DelayCmd))
+                ' Only sent lines advance the progress. When a script contains directives, the
+                ' final value stays below MxPro.
+                Frm.MxValue = Frm.MxValue + 1
+            End If
+        Next Cnt
+
+        Frm.Hide()
+        Frm.Dispose()
+
+    End Sub
+
+    Private Sub Button17Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim PathUtExcfg As String = Application.StartupPath & "\UtExCfg.UTI"
+        If File.Exists(PathUtExcfg) Then
+            ' Lecture du path de l'appli
+            Dim Sin As New FileStream(PathUtExcfg, FileMode.Open, FileAccess.Read)
+            Dim Sis As New StreamReader(Sin)
+            ' Only the first line of the file is used as the path to start.
+            Dim BufStr As String = Sis.ReadLine
+            Sis.Close()
+            Sis.Dispose()
+            Sin.Dispose()
+
+            Try
+                Process.Start(BufStr)
+            Catch ex As Exception
+                MsgBox("Error application not found", MsgBoxStyle.Critical, Pname)
+            End Try
+        Else
+            ' create link
+            Dim result As New MsgBoxResult
+            result = MsgBox("There is no configuration software defined." & vbNewLine & "would you like to define one now ?", MsgBoxStyle.OkCancel, Pname)
+            If result <> MsgBoxResult.Ok Then Exit Sub
+
+            openFileDialog1.FileName = ""
+            openFileDialog1.Filter = "Exe files (*.exe)|*.exe|All files|*.*"
+            openFileDialog1.ShowDialog()
+            Dim CfgExt As String = openFileDialog1.FileName
+            If CfgExt = "" Then Return
+            ' The button caption is the file name up to its first dot, so "C:\Tools\Cfg.exe" gives
+            ' "Cfg" and "my.tool.exe" gives "my".
+            Dim Snm() As String = CfgExt.Split("\"c)
+            Dim NameSoft As String = Snm(Snm.Length - 1)
+            Snm = NameSoft.Split("."c)
+            button17.Text = Snm(0)
+
+
+            ' Ecriture du fichier avec ce path
+            Dim Sout As New FileStream(PathUtExcfg, FileMode.OpenOrCreate, FileAccess.Write)
+            Dim Sou As New StreamWriter(Sout)
+            Sou.Write(CfgExt)
+            Sou.Close()
+            Sou.Dispose()
+            Sout.Dispose()
+            Process.Start(CfgExt)
+        End If
+    End Sub
+
+    Private Sub Button18Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim NewFrame As New Form5
+        NewFrame.Show()
+    End Sub
+
+
+    Private Sub Button21Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Clipboard.SetText(label57.Text)
+    End Sub
+
+
+    Private Sub Button22Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' The text box can be edited only while the display is paused.
+        Pause = Not Pause
+        If Pause Then
+            button22.Image = imageList1.Images(3)
+            textBox19.Enabled = True
+        Else
+            button22.Image = imageList1.Images(2)
+            textBox19.Enabled = False
+        End If
+    End Sub
+
+
+    Private Sub Button23Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim str As String
+
+        If Dip1 IsNot Nothing Then
+            str = "DIP1 : " & vbNewLine & Dip1.GetTableCon & vbNewLine
+        Else
+            str = "DIP1 : Not enabled" & vbNewLine & vbNewLine
+        End If
+        If Dip2 IsNot Nothing Then
+            str = str & "DIP2 : " & vbNewLine & Dip2.GetTableCon
+        Else
+            str = str & "DIP2 : Not enabled"
+        End If
+
+        MsgBox(str, MsgBoxStyle.Information, "Info Clients")
+        ' The client table shown to the user is also kept in the log.
+        Log = Log & str & vbNewLine
+    End Sub
+
+
+    Private Sub Dip1NewConn(ByVal sender As Object, ByVal ClientIP As String, ByVal ConOpen As Integer)
+        Log = Log & "- New client direct IP Ch.1 (" & ClientIP & ")(N° " & ConOpen.ToString & ") " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        ' The count reported by the channel is mirrored into WbReset so the status stays in step.
+        Dip1Conopen = ConOpen
+        WbReset.chan1conCli = Dip1Conopen
+    End Sub
+
+    Dim MsgDp1 As String
+    Private Sub Dip1ArriveData(ByVal sender As Object, ByVal Cmd As String, ByVal Sfm As String)
+
+        ' Data tagged "Admin" goes to MgtCmd and is never buffered or forwarded to the receiver.
+        If Sfm = "Admin" Then
+            MgtCmd(Cmd)
+        Else
+            MsgDp1 = MsgDp1 & Cmd
+            ' Fragments build up until the buffer starts with "$" and ends with LF. The whole
+            ' block is then forwarded once, and the buffer is cleared whether or not the checkbox
+            ' allows forwarding.
+            If MsgDp1.StartsWith("$") And MsgDp1.EndsWith(Chr(10)) Then
+                Log = Log & "- Command receive fm : " + Sfm + vbNewLine & "On : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine & MsgDp1
+
+                If checkBox3.Checked Then
+                    serialPort1.Write(MsgDp1)
+                    Log = Log & "Accepted" & vbNewLine
+                Else
+                    Log = Log & "Refused data fm :" + Sfm + vbNewLine
+                End If
+                MsgDp1 = ""
+            End If
+
+            ' Every raw fragment is logged as well, including the ones that finish a command
+            ' logged above.
+            Log = Log & "Receive data DIP1 fm : " + Sfm + " " + Cmd + vbNewLine
+        End If
+    End Sub
+
+    Private Sub Dip1clost(ByVal sender As Object, ByVal NewClientCount As Integer, ByVal Cliname As String)
+        Log = Log & "- Client lost " & Cliname & " direct IP Ch.1 (" & NewClientCount.ToString & ") " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        Dip1Conopen = NewClientCount
+        WbReset.chan1conCli = Dip1Conopen
+    End Sub
+
+    Dim MsgDp2 As String
+    Private Sub Dip2NewConn(ByVal sender As Object, ByVal ClientIP As String, ByVal ConOpen As Integer)
+        Log = Log & "- New client direct IP Ch.2 (" & ClientIP & ")(N° " & ConOpen.ToString & ") " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        Dip2Conopen = ConOpen
+        WbReset.chan2conCli = Dip2Conopen
+    End Sub
+
+    Private Sub Dip2ArriveData(ByVal sender As Object, ByVal Cmd As String, ByVal Sfm As String)
+        If Sfm = "Admin" Then
+            MgtCmd(Cmd)
+        Else
+            MsgDp2 = MsgDp2 & Cmd
+            ' Same buffering rule as channel 1, with checkBox4 gating forwarding to serialPort2.
+            If MsgDp2.StartsWith("$") And MsgDp2.EndsWith(Chr(10)) Then
+                Log = Log & "- Command receive fm : " + Sfm + vbNewLine & "On : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine & MsgDp2
+                If checkBox4.Checked Then
+                    serialPort2.Write(MsgDp2)
+                    Log = Log & "Accepted" & vbNewLine
+                Else
+                    Log = Log & "Refused" & vbNewLine
+                End If
+                MsgDp2 = ""
+            End If
+            Log = Log & "Receive data DIP2 fm : " + Sfm + vbNewLine + Cmd + vbNewLine
+        End If
+    End Sub
+
+    Private Sub Dip2clost(ByVal sender As Object, ByVal NewClientCount As Integer, ByVal Cliname As String)
+        Log = Log & "- Client lost" & Cliname & " Direct IP Ch.2 (" & NewClientCount.ToString & ") " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        Dip2Conopen = NewClientCount
+        WbReset.chan2conCli = Dip2Conopen
+    End Sub
+
+
+    Private Sub MirorNewConn(ByVal sender As Object, ByVal ClientIP As String, ByVal ConOpen As Integer)
+        Log = Log & "- New client mirror (" & ClientIP & ")(N° " & ConOpen.ToString & ") " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        Mirorconopen = ConOpen
+        WbReset.Mirrorconncli = Mirorconopen
+    End Sub
+
+    Private Sub MirorArriveData(ByVal sender As Object, ByVal Cmd As String, ByVal Sfm As String)
+
+    End Sub
+
+    Private Sub Mirorclost(ByVal sender As Object, ByVal NewClientCount As Integer, ByVal Cliname As String)
+        Log = Log & "- Client miror lost (" & NewClientCount.ToString & ") " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        WbReset.Mirrorconncli = NewClientCount
+        Mirorconopen = NewClientCount
+    End Sub
+
+End Class
