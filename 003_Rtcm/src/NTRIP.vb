@@ -157,8 +157,7 @@ Public Class NTRIP
         Do Until fine <> 0 Or fin > 10000
             Try
                 ReDim dta(client.Available)
-                client.Receive(dta)
-                resp = resp & Encoding.ASCII.GetString(dta, 0, dta.Length)
+                resp = resp & Encoding.ASCII.GetString(dta, 0, client.Receive(dta))
                 fine = InStr(resp, "END")
             Catch
             End Try
@@ -318,7 +317,7 @@ Public Class NTRIP
             byteread = Client.EndReceive(Asynchresult)
             Recdone.Set()
             If byteread > 0 Then
-                ReDim dta(byteread)
+                ReDim dta(byteread - 1)
                 Array.ConstrainedCopy(ClientBfr, 0, dta, 0, byteread)
                 RaiseEvent DipRec(Me, dta)
                 Watchdog.Stop()
@@ -401,7 +400,7 @@ Public Class NTRIP
 
             End Try
             If byteread > 0 Then
-                ReDim dta(byteread)
+                ReDim dta(byteread - 1)
                 Array.ConstrainedCopy(bfr, 0, dta, 0, byteread)
                 RaiseEvent DipRec(Me, dta)
                 Watchdog.Stop()

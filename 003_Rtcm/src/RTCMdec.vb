@@ -95,7 +95,7 @@ Public Class RTCMdec
         Serial1.BaudRate = Bps
         Serial1.PortName = SerialPort
         Serial1.DtrEnable = True
-        Serial1.ReceivedBytesThreshold = 10
+        ' No ReceivedBytesThreshold: Mono's setter throws NotImplementedException.
         AddHandler Serial1.DataReceived, AddressOf SerialPort1DataReceived
         AddHandler ExtraCorr.DipRec, AddressOf ExtraCorArData
         AddHandler ExtraCorr.NtripAccepted, AddressOf RtcmExtraAccepted
@@ -119,7 +119,6 @@ Public Class RTCMdec
         Serial1.PortName = SerialPort
         Serial1.BaudRate = Bps
         Serial1.DtrEnable = True
-        Serial1.ReceivedBytesThreshold = 10
         Try
             Serial1.Open()
         Catch
@@ -250,6 +249,9 @@ Public Class RTCMdec
         ' Handlers first get a Nothing payload carrying only status text. Both events arrive on a
         ' thread-pool thread.
         RaiseEvent NewEph(Nothing, Now.ToLongTimeString & " Timer Fired")
+        ' Mono never raises DataReceived, so the GSV sentences received since the last tick are
+        ' read here.
+        If Serial1.BytesToRead > 0 Then SerialPort1DataReceived(Serial1, Nothing)
         For Each Eph As Boolean In SvGPS
             If Eph = True AndAlso I < EphGps.Count AndAlso EphGps.Item(I) IsNot Nothing Then
                 DstBfr.AddRange(EphGps.Item(I))
