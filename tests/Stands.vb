@@ -31,6 +31,36 @@ Public Class Stands
         Return Port
     End Function
 
+    ''' <summary>The router stand-in on 127.0.0.1.</summary>
+    Public Sub Router()
+        Run("mono", Path.Combine(Dir, "Router.exe") & " 127.0.0.1 " & FreePort()).StandardOutput.ReadLine()
+    End Sub
+
+    ''' <summary>Caption and text of each modal dialog the code under test opened, in order.</summary>
+    Public Shared ReadOnly Dialogs As New List(Of String)
+    ''' <summary>Called with each modal dialog before it is closed, to read or fill it.</summary>
+    Public Shared Answer As Action(Of Form)
+    Shared Closer As System.Windows.Forms.Timer
+
+    ''' <summary>
+    ''' From now on, as a user would, closes every modal dialog opened on this thread (the program's
+    ''' UI thread), after recording it and handing it to Answer.
+    ''' </summary>
+    Public Shared Sub WatchDialogs()
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+        If Closer IsNot Nothing Then Return
+        Closer = New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler Closer.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(X) X.Modal AndAlso X.Visible).ToArray
+                                        Dim Msg As Reflection.FieldInfo = F.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                        Dialogs.Add(F.Text & ": " & If(Msg Is Nothing, "", CStr(Msg.GetValue(F))))
+                                        If Answer IsNot Nothing Then Answer(F)
+                                        F.Close()
+                                    Next
+                                End Sub
+        Closer.Start()
+    End Sub
+
     ''' <summary>Connects a source to the caster's mount, as a base station would.</summary>
     Public Shared Function Source(Port As Integer, Mount As String) As Socket
         Dim Skt As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
@@ -94,6 +124,8 @@ Public Class Stands
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Answer = Nothing
+        Dialogs.Clear()
         For Each P As Process In Started
             If Not P.HasExited Then P.Kill()
             P.WaitForExit()
