@@ -49,6 +49,16 @@ Partial Public Class MainForm
     Dim Pname As String
     Dim ReadingCFG As Boolean
     Dim n As Boolean
+    Private WithEvents Dip2 As DirectIP.DirectIP
+    Dim Strm2 As New CasterConnection.CasterConn
+    Dim Extracorr As New Rtcm.RTCMdec
+    Dim Chk1 As New ChkPrt
+    Dim Chk2 As New ChkPrt
+    Dim Dip1Conopen As Integer
+    Dim Dip2Conopen As Integer
+    Dim Mirorconopen As Integer
+    Dim DataRecSerial As String = ""
+    Dim Pause As Boolean
 #End Region
 
 #Region " Sub Main "
@@ -93,8 +103,7 @@ Partial Public Class MainForm
         Dim AdrDevice As String, NetNs As String = ""
         Dim DeviceType As Integer
         '' Scripting.FileSystemObject : ProgID FSO
-        ''Cette ligne ne sera opérationnelle que sous windows !
-        MyFso = Activator.CreateInstance(Type.GetTypeFromProgID("Scripting.FileSystemObject"))
+        MyFso = CreateObject("Scripting.FileSystemObject")
         Dim ess As String = Application.ExecutablePath.Substring(0, 1)
         ''Collecte des disques durs
         DriveCollection = MyFso.GetType.InvokeMember("Drives", System.Reflection.BindingFlags.GetProperty, Nothing, MyFso, Nothing)

@@ -598,4 +598,135 @@ Partial Public Class MainForm
         Mirorconopen = NewClientCount
     End Sub
 
+    Private Sub MainFormLoad(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Pname = Me.Text
+        IPM = New IPmail.IPmail
+        IPM.Version = Application.ProductVersion
+        WbReset = New WebRst.WebRst
+        WbReset.RunSince = "Server running since : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString
+        AddHandler WbReset.RstDem, AddressOf RstReq
+        AddHandler Chk1.Plost, AddressOf Dip1Plost
+        AddHandler Chk2.Plost, AddressOf Dip2Plost
+        AddHandler Strm2.ConnectionLost, AddressOf Strm2Lost
+        ' RTCMdec raises NewEph on a thread-pool thread; ExtraCorArData touches controls.
+        AddHandler Extracorr.NewEph, Sub(Dta, Msg) BeginInvoke(New Rtcm.RTCMdec.Tsend(AddressOf ExtraCorArData), Dta, Msg)
+        LedV = New Bitmap(16, 16)
+        Lic = TstLic()
+        If Lic Then
+            label56.Text = "Registered copy"
+            label56.ForeColor = Color.Green
+        Else
+            label56.Text = "Unregistered copy: use limited to 1 hour"
+            Dim Limit As New System.Windows.Forms.Timer
+            Limit.Interval = 3600000
+            AddHandler Limit.Tick, Sub() Me.Close()
+            Limit.Start()
+        End If
+        label57.Text = GetDriveSerial()
+        BtnTitle()
+        ListPort()
+        ReadConfig()
+        timer1.Start()
+    End Sub
+
+    Private Sub Strm2Lost(ByVal sender As Object)
+        ' Raised on the reconnection timer's thread once the tries have run out.
+        BeginInvoke(New MethodInvoker(Sub()
+                                          Log = Log & "- Caster 2 connection lost " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+                                          If button6.Text = "Close" Then Button6Click(Me, Nothing)
+                                      End Sub))
+    End Sub
+
+    ' The settings SaveConfig keeps in Utls.cfg, by control name, besides ChkIP and what was running.
+    Private ReadOnly CfgFields() As String = {"comboBox1", "comboBox2", "comboBox4", "comboBox3", "textBox17", "comboBox8", "checkBox3",
+        "checkBox10", "comboBox13", "textBox18", "comboBox11", "checkBox4", "checkBox11", "textBox21", "numericUpDown1", "checkBox9",
+        "textBox16", "textBox15", "textBox13", "textBox14", "textBox12", "textBox11", "comboBox6", "textBox22", "textBox23", "textBox24"}
+
+    Private Sub SaveConfig()
+        Dim Cfg As New List(Of String)
+        For Each Name As String In CfgFields
+            Dim C As Control = Controls.Find(Name, True)(0)
+            Cfg.Add(Name & "=" & If(TypeOf C Is CheckBox, CType(C, CheckBox).Checked.ToString, C.Text))
+        Next
+        Cfg.Add("ChkIP=" & ChkIP.ToString)
+        Cfg.Add("Serial1=" & serialPort1.IsOpen.ToString)
+        Cfg.Add("Serial2=" & serialPort2.IsOpen.ToString)
+        Cfg.Add("DIP1=" & (button9.Text = "Close").ToString)
+        Cfg.Add("DIP2=" & (button10.Text = "Close").ToString)
+        Cfg.Add("Mirror=" & (button13.Text = "Close").ToString)
+        File.WriteAllLines(Application.StartupPath & "\Utls.cfg", Cfg)
+    End Sub
+
+    Private Sub ReadConfig()
+        Dim CfgFile As String = Application.StartupPath & "\Utls.cfg"
+        If Not File.Exists(CfgFile) Then Return
+        Dim Cfg As New Dictionary(Of String, String)
+        For Each Line As String In File.ReadAllLines(CfgFile)
+            If Line.Contains("=") Then Cfg(Line.Substring(0, Line.IndexOf("="))) = Line.Substring(Line.IndexOf("=") + 1)
+        Next
+        Dim Running As Func(Of String, Boolean) = Function(Key) Cfg.ContainsKey(Key) AndAlso CBool(Cfg(Key))
+        ReadingCFG = True
+        For Each Name As String In CfgFields.Where(AddressOf Cfg.ContainsKey)
+            Dim C As Control = Controls.Find(Name, True)(0)
+            If TypeOf C Is CheckBox Then
+                CType(C, CheckBox).Checked = CBool(Cfg(Name))
+            ElseIf TypeOf C Is NumericUpDown Then
+                CType(C, NumericUpDown).Value = CDec(Cfg(Name))
+            Else
+                C.Text = Cfg(Name)
+            End If
+        Next
+        ChkIP = Running("ChkIP")
+        ReadingCFG = False
+        ' The form is the sender, so the restarts write no log lines.
+        If Running("Serial1") Then Button1Click(Me, Nothing)
+        If Running("Serial2") Then Button2Click(Me, Nothing)
+        If Running("DIP1") Then Button9Click(Me, Nothing)
+        If Running("DIP2") Then Button10Click(Me, Nothing)
+        If Running("Mirror") Then Button13Click(Me, Nothing)
+    End Sub
+
+    Private Sub Button1Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        OpenOrClose(serialPort1, button1, comboBox1, comboBox2)
+    End Sub
+
+    Private Sub Button2Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        OpenOrClose(serialPort2, button2, comboBox4, comboBox3)
+    End Sub
+
+    ''' <summary>
+    ''' Opens a channel's serial port with the chosen port name (a typed device path too) and baud
+    ''' rate, or closes it.
+    ''' </summary>
+    Private Sub OpenOrClose(ByVal Port As SerialPort, ByVal Btn As Button, ByVal PortName As ComboBox, ByVal Baud As ComboBox)
+        If Port.IsOpen Then
+            Port.Close()
+            Btn.Text = "Open"
+            Return
+        End If
+        Try
+            Port.PortName = PortName.Text
+            Port.BaudRate = CInt(Baud.Text)
+            Port.Open()
+            Btn.Text = "Close"
+        Catch ex As Exception
+            MsgBox("Unable to open " & PortName.Text & vbNewLine & ex.Message, MsgBoxStyle.Critical, Pname)
+        End Try
+    End Sub
+
+    Private Sub Timer1Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Not Pause Then
+            textBox19.AppendText(DataRecSerial)
+            DataRecSerial = ""
+        End If
+        If ResetReq Then
+            ResetReq = False
+            ResetAllConn()
+        End If
+        If Log <> "" Then
+            File.AppendAllText(Application.StartupPath & "\Utls.log", Log)
+            Log = ""
+        End If
+    End Sub
+
 End Class
