@@ -10,5 +10,6 @@ if [ -n "$missing" ]; then
 fi
 gcc -shared -fPIC -o stubs/ptyshim.so stubs/ptyshim.c -ldl
 for p in tests/Tests.vbproj 003_Rtcm/example/Example.vbproj; do dotnet build $p -nologo -v q; done
-runner=$(find ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472 -name xunit.console.exe)
-unshare -n sh -c "ip link set lo up && cd tests/bin/Debug/net48 && LANG=en_US.UTF-8 MONO_IOMAP=all LD_PRELOAD=$PWD/stubs/ptyshim.so xvfb-run -a mono $runner Tests.dll -noshadow $*"
+# The runner sits beside the programs, so their Application.StartupPath is that folder.
+cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/* tests/bin/Debug/net48/
+unshare -n sh -c "ip link set lo up && cd tests/bin/Debug/net48 && PATH=$PWD/stubs:\$PATH LANG=en_US.UTF-8 MONO_IOMAP=all LD_PRELOAD=$PWD/stubs/ptyshim.so xvfb-run -a mono --debug xunit.console.exe Tests.dll -noshadow $*"

@@ -29,7 +29,8 @@ Public Class Cpy
         Dim Ask As New Pwd
         Ask.ShowDialog()
         If Not Ask.IsPwd Then
-            Me.Close()
+            ' Mono ignores Close while the form is being shown.
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             Return
         End If
         If File.Exists(CpFile) Then textBox1.Text = File.ReadAllText(CpFile)

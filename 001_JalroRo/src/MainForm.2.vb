@@ -159,7 +159,7 @@ Partial Public Class MainForm
             Sr.Close()
             Sr.Dispose()
             Fd.Dispose()
-            Arrst = line.Split("\")
+            Arrst = line.Split("\"c, "/"c)
             Rx = Arrst.Length - 1
             Arin = Arrst(Rx).Split(".")
             Button17.Text = Arin(0)

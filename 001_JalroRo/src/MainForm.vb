@@ -443,9 +443,9 @@ Partial Public Class MainForm
             openFileDialog1.ShowDialog()
             Dim CfgExt As String = openFileDialog1.FileName
             If CfgExt = "" Then Return
-            ' The button caption is the file name up to its first dot, so "C:\Tools\Cfg.exe" gives
-            ' "Cfg" and "my.tool.exe" gives "my".
-            Dim Snm() As String = CfgExt.Split("\"c)
+            ' The button caption is the file name up to its first dot, so "C:\Tools\Cfg.exe" or
+            ' "/opt/Cfg.exe" gives "Cfg" and "my.tool.exe" gives "my".
+            Dim Snm() As String = CfgExt.Split("\"c, "/"c)
             Dim NameSoft As String = Snm(Snm.Length - 1)
             Snm = NameSoft.Split("."c)
             button17.Text = Snm(0)

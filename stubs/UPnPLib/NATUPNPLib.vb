@@ -25,7 +25,7 @@ Namespace NATUPNPLib
         ''' <summary>The gateway's mappings, or Nothing when no gateway answers.</summary>
         Public ReadOnly Property StaticPortMappingCollection As IStaticPortMappingCollection
             Get
-                Dim Found As List(Of String) = Ssdp.Search(WanIp, 2, True)
+                Dim Found As List(Of String) = Ssdp.Search(WanIp, 3, True)
                 If Found.Count = 0 Then Return Nothing
                 Dim Service As XElement = Ssdp.Fetch(Found(0)).Descendants.First(Function(E) E.Name.LocalName = "service" AndAlso Ssdp.Value(E, "serviceType") = WanIp)
                 Return New Mappings(New Uri(New Uri(Found(0)), Ssdp.Value(Service, "controlURL")).ToString)

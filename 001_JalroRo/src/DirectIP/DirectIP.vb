@@ -66,7 +66,8 @@ Public Class DirectIP
             Clients.Add(Cli)
             Count = Clients.Count
         End SyncLock
-        Raise(Sub() RaiseEvent NewConn(Me, Cli.Name, Count))
+        Dim Address As String = Cli.Name
+        Raise(Sub() RaiseEvent NewConn(Me, Address, Count))
         Receive(Cli)
     End Sub
 

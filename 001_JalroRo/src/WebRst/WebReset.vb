@@ -195,6 +195,7 @@ Friend Class WebRst
         Response = Context.Response
         Response.ContentLength64 = Buffer.Length
         Response.OutputStream.Write(Buffer, 0, Buffer.Length)
+        Response.Close()
         Listener.BeginGetContext(New AsyncCallback(AddressOf ProcessRequest), WebSvr)
 
     End Sub
