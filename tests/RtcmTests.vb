@@ -6,7 +6,7 @@ Imports Rtcm
 
 Public Class RtcmTests
     ' A receiver's GSV sentences naming GPS 5 and 7, and GLONASS 67 and 68 (slots 3 and 4).
-    Shared ReadOnly Gsv As Byte() = Encoding.ASCII.GetBytes("$GPGSV,1,1,03,05,45,120,40,07,30,200,35,20,10,050,30*7A" & vbCrLf &
+    Public Shared ReadOnly Gsv As Byte() = Encoding.ASCII.GetBytes("$GPGSV,1,1,03,05,45,120,40,07,30,200,35,20,10,050,30*7A" & vbCrLf &
                                                             "$GLGSV,1,1,02,67,40,100,38,68,20,300,33*6B" & vbCrLf)
 
     ''' <summary>An RTCM 3 frame of the type for satellite Sv: 0xD3, length, payload, 3 CRC bytes.</summary>

@@ -145,6 +145,11 @@ Public Class ServerTests
         Assert.True(Stands.WaitFor(Function() File.Exists(Cfg) AndAlso File.ReadAllText(Cfg).Contains("ChkIP=True")))
         Assert.Contains("firewall set portopening protocol=TCP port=" & Port & " name=", File.ReadAllText(Path.Combine(Stands.Dir, "netsh.log")))
         Assert.True(Stands.WaitFor(Function() Logged().Contains("- New client direct IP Ch.1 (127.0.0.1)(N° 2)")))
+        Assert.True(Stands.WaitFor(Function() Logged().Contains("rover - 127.0.0.1 - ")))
+        Click("button18")
+        Dim Shown As Form5 = Application.OpenForms.OfType(Of Form5).Single
+        Assert.Contains("rover - 127.0.0.1 - ", Shown.Controls("textBox1").Text)
+        Shown.Close()
         Click("button9")
         Assert.False(Listening(Port))
 
@@ -218,6 +223,7 @@ Public Class ServerTests
         End Using
         Assert.True(Stands.WaitFor(Function() Logged().Contains("Reset all connection")))
         Assert.Equal("Close", Ctl(Of Button)(Main, "button9").Text)
+        Assert.True(Listening(CInt(Ctl(Of TextBox)(Main, "textBox17").Text)))
     End Sub
 
     <Fact>
@@ -254,5 +260,201 @@ Public Class ServerTests
         For Each P As Process In Process.GetProcessesByName("UtlsCtrl")
             P.Kill()
         Next
+    End Sub
+
+    ''' <summary>Answers Mono's file dialog with this path, as a user typing it and clicking Open.</summary>
+    Shared Sub ChooseFile(Dialog As Form, FilePath As String)
+        Dim All As IEnumerable(Of Control) = Dialog.Controls.Cast(Of Control)
+        All = All.Concat(All.SelectMany(Function(C) C.Controls.Cast(Of Control)))
+        All.OfType(Of ComboBox).First(Function(C) C.GetType Is GetType(ComboBox) AndAlso C.DropDownStyle = ComboBoxStyle.DropDown).Text = FilePath
+        All.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Open").PerformClick()
+    End Sub
+
+    ''' <summary>Opens channel 1 (or 2) on a receiver pty, as the user picks the port and clicks Open.</summary>
+    Function Receiver(Optional Channel As Integer = 1) As String
+        Receiver = S.Pty("ttyUtls" & Channel)
+        Type(If(Channel = 1, "comboBox1", "comboBox4"), Receiver)
+        Click(If(Channel = 1, "button1", "button2"))
+    End Function
+
+    Function StartDip(Button As String, Box As String) As Integer
+        StartDip = Stands.FreePort()
+        Type(Box, StartDip.ToString)
+        Click(Button)
+    End Function
+
+    <Fact>
+    Public Sub ReceiverDataReachesDirectIPTheMirrorAndCaster2()
+        Dim Ch1 As String = Receiver(1), Ch2 As String = Receiver(2)
+        Dim Dip1 As Integer = StartDip("button9", "textBox17"), Dip2 As Integer = StartDip("button10", "textBox18"), Mirror As Integer = StartDip("button13", "textBox21")
+        Dim Caster As Integer = S.Caster()
+        Type("textBox16", "127.0.0.1")
+        Type("textBox15", Caster.ToString)
+        Type("textBox13", "srcpwd")
+        Type("textBox14", "UTLS")
+        Click("button6")
+        Dim Clients() As Socket = {Client(Dip1), Client(Dip1, "rover:secret"), Client(Mirror), Client(Caster, "user:pass"), Client(Dip2)}
+        Assert.StartsWith("ICY 200 OK", Stands.ReadText(Clients(1), 300))
+        Assert.StartsWith("ICY 200 OK", Stands.ReadText(Clients(3), 300))
+        Stands.Pump(1)
+        Dim Data1 As Byte() = Enumerable.Range(0, 300).Select(Function(I) CByte(I Mod 256)).ToArray, Data2 As Byte() = {7, 8, 9}
+        Using Rx1 As FileStream = Stands.Receiver(Ch1), Rx2 As FileStream = Stands.Receiver(Ch2)
+            Rx1.Write(Data1, 0, Data1.Length)
+            Rx1.Flush()
+            Rx2.Write(Data2, 0, Data2.Length)
+            Rx2.Flush()
+            Stands.Pump(1)
+        End Using
+        For I As Integer = 0 To 3
+            Assert.Equal(Data1, Stands.ReadBytes(Clients(I), 300))
+        Next
+        Assert.Equal(Data2, Stands.ReadBytes(Clients(4), 300))
+    End Sub
+
+    <Fact>
+    Public Sub ConsoleSendsCommandsAndScriptsAndShowsWhatComesBack()
+        Dim Ch1 As String = Receiver()
+        Using Rx As FileStream = Stands.Receiver(Ch1)
+            Dim Heard As Func(Of String) = Stands.Listen(Rx)
+            Type("comboBox12", "get pos")
+            Click("button11")
+            Stands.WaitFor(Function() Heard() = "GET POS" & vbCrLf)
+            Assert.Equal("GET POS" & vbCrLf, Heard())
+            Assert.Equal({"GET POS"}, Ctl(Of ComboBox)(Main, "comboBox12").Items.Cast(Of String))
+            Ctl(Of RadioButton)(Main, "radioButton2").Checked = True
+            Click("button11")
+            Assert.Equal("UTLS-Server: Channel 2 serial port" & vbNewLine & "is close", Stands.Dialogs.Last)
+            Ctl(Of RadioButton)(Main, "radioButton1").Checked = True
+
+            Dim Script As String = Path.Combine(Stands.Dir, "rate.ucm")
+            File.WriteAllText(Script, "$UTCMD,PSE,100" & vbCrLf & "$UTCMD,PARAM,Output rate ?" & vbCrLf & "SET RATE 1" & vbCrLf & "GET POS" & vbCrLf)
+            Stands.Answer = Sub(Dialog)
+                                If TypeOf Dialog Is Form4 Then Dialog.Controls("textBox1").Text = "SET RATE 5" Else ChooseFile(Dialog, Script)
+                            End Sub
+            Click("button16")
+            Assert.True(Stands.WaitFor(Function() Heard() = "GET POS" & vbCrLf & "SET RATE 5" & vbCrLf & "GET POS" & vbCrLf))
+
+            ' The display shows the sent script lines, then what the receiver sends, unless paused.
+            Dim Display As TextBox = Ctl(Of TextBox)(Main, "textBox19")
+            Rx.Write({65, 13, 10}, 0, 3)
+            Rx.Flush()
+            Stands.WaitFor(Function() Display.Text.EndsWith("A" & vbCrLf))
+            Assert.Equal("SET RATE 5" & vbCrLf & "GET POS" & vbCrLf & "A" & vbCrLf, Display.Text)
+            Click("button22")
+            Rx.Write({66}, 0, 1)
+            Rx.Flush()
+            Stands.Pump(2)
+            Assert.True(Display.Enabled)
+            Assert.EndsWith("A" & vbCrLf, Display.Text)
+            Click("button22")
+            Assert.True(Stands.WaitFor(Function() Display.Text.EndsWith("B")))
+            Click("button12")
+            Stands.Pump(1.5)
+            Assert.Equal("", Display.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ADirectIPCommandReachesTheReceiverOnlyWhenAccepted()
+        Dim Ch1 As String = Receiver()
+        Ctl(Of CheckBox)(Main, "checkBox3").Checked = True
+        Dim Port As Integer = StartDip("button9", "textBox17")
+        Using Rx As FileStream = Stands.Receiver(Ch1)
+            Dim Heard As Func(Of String) = Stands.Listen(Rx)
+            Dim Raw As Socket = Client(Port)
+            Raw.Send(Encoding.ASCII.GetBytes("$PASHS,"))
+            Raw.Send(Encoding.ASCII.GetBytes("RST" & vbCrLf))
+            Assert.True(Stands.WaitFor(Function() Heard() = "$PASHS,RST" & vbCrLf))
+            Click("button9")
+            Ctl(Of CheckBox)(Main, "checkBox3").Checked = False
+            Port = StartDip("button9", "textBox17")
+            Client(Port).Send(Encoding.ASCII.GetBytes("$PASHS,OFF" & vbCrLf))
+            Assert.True(Stands.WaitFor(Function() Logged().Contains("Refused data fm :127.0.0.1")))
+            Assert.Equal("$PASHS,RST" & vbCrLf, Heard())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Caster2LossIsLoggedAndTheButtonReturnsToConnect()
+        Dim Ch1 As String = Receiver()
+        Dim Caster As Integer = S.Caster()
+        Type("textBox16", "127.0.0.1")
+        Type("textBox15", Caster.ToString)
+        Type("textBox13", "srcpwd")
+        Type("textBox14", "UTLS")
+        Type("textBox12", "1")
+        Type("textBox11", "1")
+        Click("button6")
+        Assert.Equal("Close", Ctl(Of Button)(Main, "button6").Text)
+        S.Started.Last.Kill()
+        Using Rx As FileStream = Stands.Receiver(Ch1)
+            Assert.True(Stands.WaitFor(Function()
+                                           Rx.Write({1, 2, 3}, 0, 3)
+                                           Rx.Flush()
+                                           Return Ctl(Of Button)(Main, "button6").Text = "Connect"
+                                       End Function, 20))
+        End Using
+        Assert.True(Stands.WaitFor(Function() Logged().Contains("- Caster 2 connection lost")))
+        Assert.True(Ctl(Of TextBox)(Main, "textBox16").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ExtraCorrectionsReachDirectIPClients()
+        S.Caster(2101, "YOUR_USER", "YOUR_PASSWORD")
+        Dim Src As Socket = Stands.Source(2101, "RTCM3EPH01")
+        Dim Com As String = S.Pty("COM3")
+        Ctl(Of ComboBox)(Main, "comboBox13").SelectedIndex = 1
+        Dim Rover As Socket = Client(StartDip("button9", "textBox17"), "rover:secret")
+        Assert.StartsWith("ICY 200 OK", Stands.ReadText(Rover, 300))
+        Stands.Pump(1)
+        Dim Gps5 As Byte() = RtcmTests.Frame(1019, 5, 61)
+        Src.Send(Gps5.Concat(RtcmTests.Frame(1004, 1, 20)).ToArray)
+        Using Rx As FileStream = Stands.Receiver(Com)
+            Assert.True(Stands.WaitFor(Function()
+                                           Rx.Write(RtcmTests.Gsv, 0, RtcmTests.Gsv.Length)
+                                           Rx.Flush()
+                                           Stands.Pump(0.5)
+                                           Return Rover.Available >= Gps5.Length
+                                       End Function, 45))
+        End Using
+        Assert.Equal(Gps5, Stands.ReadBytes(Rover, 300))
+        Assert.NotNull(Ctl(Of PictureBox)(Main, "pictureBox3").Image)
+        Src.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NewVersionIsToldOnlyWhenTheServerHasAnother()
+        Dim Web As String = Path.Combine(Stands.Dir, "www")
+        Directory.CreateDirectory(Web)
+        File.WriteAllText(Path.Combine(Web, "cver.php"), "Version is 0.0.1")
+        S.Run("python3", "-m http.server 80 --bind 127.0.0.2 --directory " & Web)
+        Assert.True(Stands.WaitFor(Function()
+                                       Try
+                                           Using Probe As New TcpClient("127.0.0.2", 80)
+                                           End Using
+                                           Return True
+                                       Catch ex As SocketException
+                                           Return False
+                                       End Try
+                                   End Function))
+        Dim Raw As Socket = Client(StartDip("button9", "textBox17"))
+        Raw.Send(Encoding.ASCII.GetBytes("$GALLARA,CMD,NEWVER"))
+        Assert.True(Stands.WaitFor(Function() Stands.Dialogs.Contains("New version: ")))
+        Stands.Dialogs.Clear()
+        File.WriteAllText(Path.Combine(Web, "cver.php"), "Version is " & Application.ProductVersion)
+        Raw.Send(Encoding.ASCII.GetBytes("$GALLARA,CMD,NEWVER"))
+        Stands.Pump(3)
+        Assert.Empty(Stands.Dialogs)
+    End Sub
+
+    <Fact>
+    Public Sub TheMirrorStartsAndEndsUtlsCtrl()
+        Ctl(Of CheckBox)(Main, "checkBox9").Checked = True
+        Dim Port As Integer = StartDip("button13", "textBox21")
+        Assert.True(Stands.WaitFor(Function() Process.GetProcessesByName("UtlsCtrl").Any))
+        Assert.True(Stands.WaitFor(Function() File.Exists(Path.Combine(Stands.Dir, "UtlsCtrl.log"))))
+        Assert.Equal(Port & vbLf, File.ReadAllText(Path.Combine(Stands.Dir, "UtlsCtrl.log")))
+        Click("button13")
+        Assert.True(Stands.WaitFor(Function() Not Process.GetProcessesByName("UtlsCtrl").Any))
     End Sub
 End Class

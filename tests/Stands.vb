@@ -12,7 +12,7 @@ Imports System.Threading
 ''' </summary>
 Public Class Stands
     Implements IDisposable
-    ReadOnly Started As New List(Of Process)
+    Public ReadOnly Started As New List(Of Process)
     Public Shared ReadOnly Dir As String = AppDomain.CurrentDomain.BaseDirectory
 
     Public Function Run(FileName As String, Args As String) As Process
@@ -24,10 +24,10 @@ Public Class Stands
         Return P
     End Function
 
-    ''' <summary>The caster stand-in on 127.0.0.1 (source password "srcpwd", user "user"/"pass"); its port.</summary>
-    Public Function Caster(Optional Port As Integer = 0) As Integer
+    ''' <summary>The caster stand-in on 127.0.0.1 (source password "srcpwd"); its port.</summary>
+    Public Function Caster(Optional Port As Integer = 0, Optional User As String = "user", Optional Pass As String = "pass") As Integer
         If Port = 0 Then Port = FreePort()
-        Run("mono", Path.Combine(Dir, "NtripCaster.exe") & " 127.0.0.1 " & Port & " srcpwd user pass").StandardOutput.ReadLine()
+        Run("mono", Path.Combine(Dir, "NtripCaster.exe") & " 127.0.0.1 " & Port & " srcpwd " & User & " " & Pass).StandardOutput.ReadLine()
         Return Port
     End Function
 
@@ -85,6 +85,39 @@ Public Class Stands
     Public Shared Function Receiver(PtyName As String) As FileStream
         Return New FileStream(PtyName & ".rx", FileMode.Open, FileAccess.ReadWrite)
     End Function
+
+    ''' <summary>Collects, on a thread of its own, what the program writes to the receiver's serial line.</summary>
+    Public Shared Function Listen(Rx As FileStream) As Func(Of String)
+        Dim Got As New StringBuilder
+        Dim Reader As New Thread(Sub()
+                                     Dim Bfr(4095) As Byte, N As Integer
+                                     Try
+                                         Do
+                                             N = Rx.Read(Bfr, 0, Bfr.Length)
+                                             SyncLock Got
+                                                 Got.Append(Encoding.ASCII.GetString(Bfr, 0, N))
+                                             End SyncLock
+                                         Loop Until N = 0
+                                     Catch ex As Exception
+                                     End Try
+                                 End Sub)
+        Reader.IsBackground = True
+        Reader.Start()
+        Return Function()
+                   SyncLock Got
+                       Return Got.ToString
+                   End SyncLock
+               End Function
+    End Function
+
+    ''' <summary>Lets the program run for Seconds, its UI messages pumped.</summary>
+    Public Shared Sub Pump(Seconds As Double)
+        Dim Until As Date = Now.AddSeconds(Seconds)
+        Do While Now < Until
+            Application.DoEvents()
+            Thread.Sleep(50)
+        Loop
+    End Sub
 
     Public Shared Function FreePort() As Integer
         Dim L As New TcpListener(IPAddress.Loopback, 0)

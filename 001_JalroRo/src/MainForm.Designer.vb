@@ -40,6 +40,7 @@ Partial Class MainForm
     Private openFileDialog1 As System.Windows.Forms.OpenFileDialog
     Private imageList1 As System.Windows.Forms.ImageList
     Private timer1 As System.Windows.Forms.Timer
+    Private timer3 As System.Windows.Forms.Timer
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
@@ -118,6 +119,7 @@ Partial Class MainForm
         Me.imageList1 = New System.Windows.Forms.ImageList(Me.components)
         Me.timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.timer2 = New System.Windows.Forms.Timer(Me.components)
+        Me.timer3 = New System.Windows.Forms.Timer(Me.components)
         Me.SuspendLayout()
         '
         'imageList1: blank placeholders (2 running, 3 paused)
@@ -568,6 +570,12 @@ Partial Class MainForm
         '
         Me.timer1.Interval = 1000
         AddHandler Me.timer1.Tick, AddressOf Me.Timer1Tick
+        '
+        'timer3: reads the serial channels
+        '
+        Me.timer3.Enabled = True
+        Me.timer3.Interval = 50
+        AddHandler Me.timer3.Tick, AddressOf Me.Timer3Tick
         '
         'timer2
         '

@@ -729,4 +729,24 @@ Partial Public Class MainForm
         End If
     End Sub
 
+    ' Mono never raises SerialPort.DataReceived, so the channels are polled.
+    Private Sub Timer3Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Relay(serialPort1, Dip1, Miror, "Channel 1")
+        Relay(serialPort2, Dip2, Nothing, "Channel 2")
+    End Sub
+
+    ''' <summary>
+    ''' Hands what a channel's receiver sent to its Direct IP clients, the mirror (channel 1) and
+    ''' caster 2 when it is connected on that channel, and keeps its text for the display.
+    ''' </summary>
+    Private Sub Relay(ByVal Port As SerialPort, ByVal Dip As DirectIP.DirectIP, ByVal Mirror As DirectIP.DirectIP, ByVal Channel As String)
+        If Not Port.IsOpen OrElse Port.BytesToRead = 0 Then Return
+        Dim Dta(Port.BytesToRead - 1) As Byte
+        ReDim Preserve Dta(Port.Read(Dta, 0, Dta.Length) - 1)
+        If Dip IsNot Nothing Then Dip.SendData(Dta)
+        If Mirror IsNot Nothing Then Mirror.SendData(Dta)
+        If button6.Text = "Close" AndAlso comboBox6.Text = Channel Then Strm2.SendCorr(Dta)
+        DataRecSerial = DataRecSerial & System.Text.Encoding.ASCII.GetString(Dta)
+    End Sub
+
 End Class
