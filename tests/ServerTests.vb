@@ -457,4 +457,18 @@ Public Class ServerTests
         Click("button13")
         Assert.True(Stands.WaitFor(Function() Not Process.GetProcessesByName("UtlsCtrl").Any))
     End Sub
+
+    <Fact>
+    Public Sub WatchdogResetsAllWhenDirectIPStopsAnswering()
+        Receiver()
+        Dim Port As Integer = StartDip("button9", "textBox17")
+        Dim Hidden As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        ' The watchdog checks every tick (10 s) instead of every 31, and DIP 1's listener dies under
+        ' the program, which still shows it running.
+        GetType(ChkPrt).GetField("_Divider", Hidden).SetValue(GetType(MainForm).GetField("Chk1", Hidden).GetValue(Main), 0)
+        CType(GetType(MainForm).GetField("_Dip1", Hidden).GetValue(Main), DirectIP.DirectIP).CloseAll()
+        Assert.False(Listening(Port))
+        Assert.True(Stands.WaitFor(Function() Logged().Contains("RESET DIP1 ON WATCHDOG REQUEST"), 30))
+        Assert.True(Stands.WaitFor(Function() Listening(Port)))
+    End Sub
 End Class
