@@ -250,13 +250,18 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub TheExternalConfigProgramIsRememberedAndStarted()
-        File.WriteAllText(Path.Combine(Stands.Dir, "UtExCfg.UTI"), Path.Combine(Stands.Dir, "UtlsCtrl.exe"))
+    Public Sub TheChosenConfigProgramIsStartedAndRemembered()
+        Dim Program As String = Path.Combine(Stands.Dir, "UtlsCtrl.exe")
+        Stands.Answer = Sub(Dialog)
+                            If Dialog.Text = "UTLS-Server" Then Dialog.DialogResult = DialogResult.OK Else ChooseFile(Dialog, Program)
+                        End Sub
+        Click("button17")
+        Assert.Equal("UtlsCtrl", Ctl(Of Button)(Main, "button17").Text)
+        Assert.Equal(Program, File.ReadAllText(Path.Combine(Stands.Dir, "UtExCfg.UTI")))
+        Assert.True(Stands.WaitFor(Function() File.Exists(Path.Combine(Stands.Dir, "UtlsCtrl.log"))))
         Main.Close()
         Main = Start()
         Assert.Equal("UtlsCtrl", Ctl(Of Button)(Main, "button17").Text)
-        Click("button17")
-        Assert.True(Stands.WaitFor(Function() File.Exists(Path.Combine(Stands.Dir, "UtlsCtrl.log"))))
         For Each P As Process In Process.GetProcessesByName("UtlsCtrl")
             P.Kill()
         Next
