@@ -17,10 +17,14 @@ Friend Module Ssdp
             Udp.Client.SetSocketOption(SocketOptionLevel.IP, SocketOptionName.MulticastInterface, Local.GetAddressBytes)
             Dim Req As Byte() = Encoding.ASCII.GetBytes("M-SEARCH * HTTP/1.1" & vbCrLf & "HOST: 239.255.255.250:1900" & vbCrLf &
                 "MAN: ""ssdp:discover""" & vbCrLf & "MX: 1" & vbCrLf & "ST: " & SearchType & vbCrLf & vbCrLf)
-            Udp.Send(Req, Req.Length, New IPEndPoint(IPAddress.Parse("239.255.255.250"), 1900))
-            Dim Until As Date = Now.AddSeconds(Seconds), From As IPEndPoint = Nothing
+            Dim Until As Date = Now.AddSeconds(Seconds), Resend As Date = Now, From As IPEndPoint = Nothing
             Do While Now < Until AndAlso Not (FirstOnly AndAlso Found.Count > 0)
-                Udp.Client.ReceiveTimeout = Math.Max(1, CInt((Until - Now).TotalMilliseconds))
+                ' SSDP runs over UDP, so the search is sent again each second until the time is up.
+                If Now >= Resend Then
+                    Udp.Send(Req, Req.Length, New IPEndPoint(IPAddress.Parse("239.255.255.250"), 1900))
+                    Resend = Now.AddSeconds(1)
+                End If
+                Udp.Client.ReceiveTimeout = Math.Max(1, CInt(Math.Min((Until - Now).TotalMilliseconds, (Resend - Now).TotalMilliseconds)))
                 Try
                     For Each Line As String In Encoding.ASCII.GetString(Udp.Receive(From)).Split(ControlChars.Lf)
                         If Line.ToUpper.StartsWith("LOCATION:") AndAlso Not Found.Contains(Line.Substring(9).Trim) Then Found.Add(Line.Substring(9).Trim)
