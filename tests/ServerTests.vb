@@ -282,6 +282,14 @@ Public Class ServerTests
         Click(If(Channel = 1, "button1", "button2"))
     End Function
 
+    ''' <summary>Fills caster 2's fields for the stand-in's mount UTLS on this port.</summary>
+    Sub Caster2To(Port As Integer)
+        Type("textBox16", "127.0.0.1")
+        Type("textBox15", Port.ToString)
+        Type("textBox13", "srcpwd")
+        Type("textBox14", "UTLS")
+    End Sub
+
     Function StartDip(Button As String, Box As String) As Integer
         StartDip = Stands.FreePort()
         Type(Box, StartDip.ToString)
@@ -293,10 +301,7 @@ Public Class ServerTests
         Dim Ch1 As String = Receiver(1), Ch2 As String = Receiver(2)
         Dim Dip1 As Integer = StartDip("button9", "textBox17"), Dip2 As Integer = StartDip("button10", "textBox18"), Mirror As Integer = StartDip("button13", "textBox21")
         Dim Caster As Integer = S.Caster()
-        Type("textBox16", "127.0.0.1")
-        Type("textBox15", Caster.ToString)
-        Type("textBox13", "srcpwd")
-        Type("textBox14", "UTLS")
+        Caster2To(Caster)
         Click("button6")
         Dim Clients() As Socket = {Client(Dip1), Client(Dip1, "rover:secret"), Client(Mirror), Client(Caster, "user:pass"), Client(Dip2)}
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Clients(1), 300))
@@ -383,10 +388,7 @@ Public Class ServerTests
     Public Sub Caster2LossIsLoggedAndTheButtonReturnsToConnect()
         Dim Ch1 As String = Receiver()
         Dim Caster As Integer = S.Caster()
-        Type("textBox16", "127.0.0.1")
-        Type("textBox15", Caster.ToString)
-        Type("textBox13", "srcpwd")
-        Type("textBox14", "UTLS")
+        Caster2To(Caster)
         Type("textBox12", "1")
         Type("textBox11", "1")
         Click("button6")
