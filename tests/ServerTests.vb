@@ -30,6 +30,7 @@ Public Class ServerTests
     End Function
 
     Sub Click(Name As String)
+        Stands.WatchDialogs()
         Ctl(Of Button)(Main, Name).PerformClick()
         Application.DoEvents()
     End Sub

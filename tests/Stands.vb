@@ -43,11 +43,13 @@ Public Class Stands
     Shared Closer As System.Windows.Forms.Timer
 
     ''' <summary>
-    ''' From now on, as a user would, closes every modal dialog opened on this thread (the program's
-    ''' UI thread), after recording it and handing it to Answer.
+    ''' Makes this thread the program's UI thread, with the WinForms context Application.Run gives
+    ''' (xunit's own would wait, when the test ends, for each event still queued for the form), and
+    ''' from now on, as a user would, closes every modal dialog opened on it, after recording it and
+    ''' handing it to Answer.
     ''' </summary>
     Public Shared Sub WatchDialogs()
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+        If Not TypeOf SynchronizationContext.Current Is WindowsFormsSynchronizationContext Then SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         If Closer IsNot Nothing Then Return
         Closer = New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler Closer.Tick, Sub()
