@@ -98,15 +98,13 @@ Public Class ServerTests
 
     <Fact>
     Public Sub SavedSettingsAreRestoredAndDirectIPRestartsByItself()
-        Dim Port As Integer = Stands.FreePort()
-        Type("textBox17", Port.ToString)
         Type("comboBox8", "7")
         Ctl(Of CheckBox)(Main, "checkBox10").Checked = True
         Ctl(Of ComboBox)(Main, "comboBox3").SelectedIndex = 5
         Ctl(Of NumericUpDown)(Main, "numericUpDown1").Value = 9
         Type("textBox14", "UTLS")
         Type("textBox22", "Base 1")
-        Click("button9")
+        Dim Port As Integer = StartDip("button9", "textBox17")
         Click("button8")
         Click("button9")
         Main.Close()
@@ -121,11 +119,9 @@ Public Class ServerTests
 
     <Fact>
     Public Sub DirectIPServesRawAndNtripClientsWithinItsLimits()
-        Dim Port As Integer = Stands.FreePort()
-        Type("textBox17", Port.ToString)
         Type("comboBox8", "3")
         Ctl(Of CheckBox)(Main, "checkBox10").Checked = True
-        Click("button9")
+        Dim Port As Integer = StartDip("button9", "textBox17")
         Dim Raw As Socket = Client(Port), Rover As Socket = Client(Port, "rover:secret")
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Rover, 500))
         Assert.Equal("HTTP/1.0 401 Unauthorized" & vbCrLf & vbCrLf, Stands.ReadText(Client(Port, "rover:bad")))
@@ -154,9 +150,7 @@ Public Class ServerTests
         Click("button9")
         Assert.False(Listening(Port))
 
-        Dim Port2 As Integer = Stands.FreePort()
-        Type("textBox18", Port2.ToString)
-        Click("button10")
+        Dim Port2 As Integer = StartDip("button10", "textBox18")
         Dim Raw2 As Socket = Client(Port2)
         Assert.True(Stands.WaitFor(Function() Logged().Contains("- New client direct IP Ch.2 (127.0.0.1)(N° 1)")))
         Click("button23")
@@ -168,9 +162,7 @@ Public Class ServerTests
 
     <Fact>
     Public Sub MirrorServesClientsWithoutAuthentication()
-        Dim Port As Integer = Stands.FreePort()
-        Type("textBox21", Port.ToString)
-        Click("button13")
+        Dim Port As Integer = StartDip("button13", "textBox21")
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Client(Port, "anyone:any"), 500))
         Click("button13")
         Assert.False(Listening(Port))
@@ -179,10 +171,9 @@ Public Class ServerTests
     <Fact>
     Public Sub Caster2ConnectsItsMountAndStaysEditableWhenRefused()
         Dim Port As Integer = S.Caster()
+        Caster2To(Port)
         Type("textBox16", "300.0.0.1")
-        Type("textBox15", Port.ToString)
         Type("textBox13", "wrong")
-        Type("textBox14", "UTLS")
         Click("button6")
         Assert.Equal("Error: Bad IPPls check and retry", Stands.Dialogs.Last)
         Type("textBox16", "127.0.0.1")
@@ -204,10 +195,8 @@ Public Class ServerTests
 
     <Fact>
     Public Sub WebPageShowsTheChannelsAndTheRightUserResetsThem()
-        Type("comboBox1", S.Pty("ttyUtls1"))
-        Click("button1")
-        Type("textBox17", Stands.FreePort().ToString)
-        Click("button9")
+        Receiver()
+        Dim Port As Integer = StartDip("button9", "textBox17")
         Type("textBox22", "Base 1")
         Type("textBox23", "admin")
         Type("textBox24", "pw")
@@ -224,7 +213,7 @@ Public Class ServerTests
         End Using
         Assert.True(Stands.WaitFor(Function() Logged().Contains("Reset all connection")))
         Assert.Equal("Close", Ctl(Of Button)(Main, "button9").Text)
-        Assert.True(Listening(CInt(Ctl(Of TextBox)(Main, "textBox17").Text)))
+        Assert.True(Listening(Port))
     End Sub
 
     <Fact>
@@ -243,9 +232,7 @@ Public Class ServerTests
         CType(Editor.Controls("button1"), Button).PerformClick()
         Editor.Close()
 
-        Dim Port As Integer = Stands.FreePort()
-        Type("textBox17", Port.ToString)
-        Click("button9")
+        Dim Port As Integer = StartDip("button9", "textBox17")
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Client(Port, "base:n3w"), 500))
         Assert.StartsWith("HTTP/1.0 401", Stands.ReadText(Client(Port, "rover:secret"), 500))
     End Sub
