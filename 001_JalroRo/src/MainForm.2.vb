@@ -174,10 +174,14 @@ Partial Public Class MainForm
         Dim r As Integer
         For r = 0 To UBound(Procs)
             'Get name of the Process
-            If Procs(r).ProcessName.ToUpper(New CultureInfo("fr-FR", False)) = ProcName.ToUpper Then
-                Pstate = True
-                Exit For
-            End If
+            Try
+                If Procs(r).ProcessName.ToUpper(New CultureInfo("fr-FR", False)) = ProcName.ToUpper Then
+                    Pstate = True
+                    Exit For
+                End If
+            Catch ex As InvalidOperationException
+                ' Ended since the list was taken: Mono reads the name only now.
+            End Try
         Next
         Return Pstate
     End Function
@@ -213,12 +217,16 @@ Partial Public Class MainForm
         Dim r As Integer
         For r = 0 To UBound(Procs)
             'Get name of the Process
-            If Procs(r).ProcessName.ToUpper(New CultureInfo("fr-FR", False)) = ToKill.ToUpper Then
-                Procs(r).CloseMainWindow()
-                Procs(r).Kill()
-                Pstate = True
-                Return Pstate
-            End If
+            Try
+                If Procs(r).ProcessName.ToUpper(New CultureInfo("fr-FR", False)) = ToKill.ToUpper Then
+                    Procs(r).CloseMainWindow()
+                    Procs(r).Kill()
+                    Pstate = True
+                    Return Pstate
+                End If
+            Catch ex As InvalidOperationException
+                ' Ended since the list was taken: Mono reads the name only now.
+            End Try
         Next
         Return Pstate
     End Function

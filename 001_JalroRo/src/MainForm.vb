@@ -90,8 +90,7 @@ Partial Public Class MainForm
                     If comboBox13.SelectedIndex = 2 Then Extracorr.SrcTc = "Nothing;RTCM3EPH"
                     If comboBox13.SelectedIndex = 3 Then
                         MsgBox("Not available yet", MsgBoxStyle.Critical, Pname)
-                    End If
-                    If Not Extracorr.Start() Then
+                    ElseIf Not Extracorr.Start() Then
                         MsgBox("Can't open extra corrections source !", MsgBoxStyle.Critical, Pname)
                         ' Resetting to index 0 marks extra corrections as off after a failed
                         ' start.
@@ -145,6 +144,7 @@ Partial Public Class MainForm
                 checkBox3.Enabled = True
                 comboBox8.Enabled = True
                 checkBox10.Enabled = True
+                comboBox13.Enabled = True
 
                 If sender.ToString <> "JalroRo.MainForm, Text: UTLS-Server" Then Log = Log & "- Direct IP ch.1 close : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
                 label46.Enabled = False

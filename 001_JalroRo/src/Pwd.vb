@@ -30,7 +30,8 @@ Public Class Pwd
         Else
             m_Pstatus = False
         End If
-        Me.Hide()
+        ' Ends the dialog: Mono re-enables the windows ShowDialog disabled only for a DialogResult.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
 End Class

@@ -22,6 +22,7 @@ Public Class DirectIP
         Public Name As String
         Public Since As Date = Now
         Public Ntrip As Boolean
+        Public Request As String = ""
         Public Bfr(4095) As Byte
     End Class
 
@@ -90,8 +91,14 @@ Public Class DirectIP
             Exit Sub
         End If
         Dim Text As String = Encoding.ASCII.GetString(Cli.Bfr, 0, N)
-        If Not Cli.Ntrip AndAlso Text.StartsWith("GET /") Then
-            If Auth AndAlso Not Users.ChkPwd(Text) Then
+        If Not Cli.Ntrip AndAlso (Cli.Request <> "" OrElse Text.StartsWith("GET /")) Then
+            ' The request is judged once it is whole: up to its empty line.
+            Cli.Request &= Text
+            If Not Cli.Request.Contains(vbCrLf & vbCrLf) Then
+                Receive(Cli)
+                Exit Sub
+            End If
+            If Auth AndAlso Not Users.ChkPwd(Cli.Request) Then
                 Send(Cli, Encoding.ASCII.GetBytes("HTTP/1.0 401 Unauthorized" & vbCrLf & vbCrLf))
                 Drop(Cli)
                 Exit Sub
