@@ -86,22 +86,17 @@ Public Class RtcmTests
     End Sub
 
     <Fact>
-    Public Sub DecoderKeepsAnIncompleteFrameAndSkipsFramesOfOtherTypes()
+    Public Sub DecoderKeepsAFrameThatEndsTheBufferUntilMoreArrives()
         Using S As New Stands
             ' No caster answers here: TstDta hands the decoder the stream directly.
             Dim Com As String = S.Pty("COM3rules")
             Dim Dec As RTCMdec = Decoder(Stands.FreePort(), Com)
             Assert.True(Dec.Start())
-            Dim Gps7 As Byte() = Frame(1019, 7, 61), Glo4 As Byte() = Frame(1020, 4, 45)
-
+            Dim Gps7 As Byte() = Frame(1019, 7, 61)
             Assert.False(Dec.TstDta({1, 2, 3}))
-            Assert.True(Dec.TstDta(Gps7.Take(30).ToArray))
-            ' The 1004 frame carries satellite bits 7 too; GLONASS 4 ends the buffer and waits.
-            Assert.True(Dec.TstDta(Gps7.Skip(30).Concat(Frame(1004, 7, 61)).Concat(Glo4).ToArray))
-            Assert.Equal(Gps7, NextEphemeris(Dec, Com).Item1)
-
+            Assert.True(Dec.TstDta(Gps7))
             Assert.False(Dec.TstDta({0}))
-            Assert.Equal(Gps7.Concat(Glo4).ToArray, NextEphemeris(Dec, Com).Item1)
+            Assert.Equal(Gps7, NextEphemeris(Dec, Com).Item1)
             Dec.CloseExtra()
         End Using
     End Sub

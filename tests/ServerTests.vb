@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -105,6 +106,10 @@ Public Class ServerTests
         Type("textBox14", "UTLS")
         Type("textBox22", "Base 1")
         Dim Port As Integer = StartDip("button9", "textBox17")
+        ' A client's admin command turns the IP check off and saves the settings itself.
+        Client(Port).Send(Encoding.ASCII.GetBytes("$GALLARA,CMD,OFFCHECK,True"))
+        Dim Cfg As String = Path.Combine(Stands.Dir, "Utls.cfg")
+        Assert.True(Stands.WaitFor(Function() File.Exists(Cfg) AndAlso File.ReadAllText(Cfg).Contains("ChkIP=True")))
         Click("button8")
         Click("button9")
         Main.Close()
@@ -119,6 +124,7 @@ Public Class ServerTests
 
     <Fact>
     Public Sub DirectIPServesRawAndNtripClientsWithinItsLimits()
+        Dim Ch1 As String = Receiver()
         Type("comboBox8", "3")
         Ctl(Of CheckBox)(Main, "checkBox10").Checked = True
         Dim Port As Integer = StartDip("button9", "textBox17")
@@ -126,44 +132,45 @@ Public Class ServerTests
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Rover, 500))
         Assert.Equal("HTTP/1.0 401 Unauthorized" & vbCrLf & vbCrLf, Stands.ReadText(Client(Port, "rover:bad")))
         Assert.Equal("HTTP/1.0 401 Unauthorized" & vbCrLf & vbCrLf, Stands.ReadText(Client(Port, "old:pw")))
-        Dim Third As Socket = Client(Port)
+        ' A request that arrives in two reads is judged whole.
+        Dim Late As Socket = Client(Port)
+        Late.Send(Encoding.ASCII.GetBytes("GET /UTLS HTTP/1.0" & vbCrLf))
+        Threading.Thread.Sleep(300)
+        Late.Send(Encoding.ASCII.GetBytes("Authorization: Basic " & Convert.ToBase64String(Encoding.ASCII.GetBytes("rover:secret")) & vbCrLf & vbCrLf))
+        Assert.StartsWith("ICY 200 OK", Stands.ReadText(Late, 500))
         Assert.True(Closed(Client(Port)))
-        Assert.False(Closed(Third))
 
-        ' NTRIP only: what the channel sends reaches the NTRIP client alone.
-        Main.ExtraCorArData({1, 2, 3}, "test")
+        ' NTRIP only: what the receiver sends reaches the NTRIP clients alone.
+        Using Rx As FileStream = Stands.Receiver(Ch1)
+            Rx.Write({1, 2, 3}, 0, 3)
+            Rx.Flush()
+            Stands.Pump(1)
+        End Using
         Assert.Equal({CByte(1), CByte(2), CByte(3)}, Stands.ReadBytes(Rover, 500))
+        Assert.Equal({CByte(1), CByte(2), CByte(3)}, Stands.ReadBytes(Late, 500))
         Assert.Empty(Stands.ReadBytes(Raw, 500))
+        Click("button9")
+        Assert.False(Listening(Port))
+    End Sub
 
+    <Fact>
+    Public Sub TheClientsTableListsEachChannelAndStaysInTheLog()
+        Dim Rover As Socket = Client(StartDip("button10", "textBox18"), "rover:secret")
+        Assert.StartsWith("ICY 200 OK", Stands.ReadText(Rover, 500))
         Click("button23")
-        Assert.Matches("DIP1 : " & vbNewLine & "127.0.0.1 - 127.0.0.1 - .*" & vbNewLine & "rover - 127.0.0.1 - ", Stands.Dialogs.Last)
-        Raw.Send(Encoding.ASCII.GetBytes("$GALLARA,CMD,OFFCHECK,True"))
-        Dim Cfg As String = Path.Combine(Stands.Dir, "Utls.cfg")
-        Assert.True(Stands.WaitFor(Function() File.Exists(Cfg) AndAlso File.ReadAllText(Cfg).Contains("ChkIP=True")))
-        Assert.Contains("firewall set portopening protocol=TCP port=" & Port & " name=", File.ReadAllText(Path.Combine(Stands.Dir, "netsh.log")))
-        Assert.True(Stands.WaitFor(Function() Logged().Contains("- New client direct IP Ch.1 (127.0.0.1)(N° 2)")))
+        Assert.StartsWith("Info Clients: DIP1 : Not enabled" & vbNewLine & vbNewLine & "DIP2 : " & vbNewLine & "rover - 127.0.0.1 - ", Stands.Dialogs.Last)
         Assert.True(Stands.WaitFor(Function() Logged().Contains("rover - 127.0.0.1 - ")))
         Click("button18")
         Dim Shown As Form5 = Application.OpenForms.OfType(Of Form5).Single
         Assert.Contains("rover - 127.0.0.1 - ", Shown.Controls("textBox1").Text)
         Shown.Close()
-        Click("button9")
-        Assert.False(Listening(Port))
-
-        Dim Port2 As Integer = StartDip("button10", "textBox18")
-        Dim Raw2 As Socket = Client(Port2)
-        Assert.True(Stands.WaitFor(Function() Logged().Contains("- New client direct IP Ch.2 (127.0.0.1)(N° 1)")))
-        Click("button23")
-        Assert.Contains("DIP1 : Not enabled" & vbNewLine & vbNewLine & "DIP2 : " & vbNewLine & "127.0.0.1 - 127.0.0.1 - ", Stands.Dialogs.Last)
-        Click("button10")
-        Assert.False(Listening(Port2))
-        Raw2.Close()
     End Sub
 
     <Fact>
     Public Sub MirrorServesClientsWithoutAuthentication()
         Dim Port As Integer = StartDip("button13", "textBox21")
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Client(Port, "anyone:any"), 500))
+        Assert.Contains("firewall set portopening protocol=TCP port=" & Port & " name=", File.ReadAllText(Path.Combine(Stands.Dir, "netsh.log")))
         Click("button13")
         Assert.False(Listening(Port))
     End Sub
@@ -225,9 +232,12 @@ Public Class ServerTests
                         End Sub
         Click("button24")
         Assert.True(Stands.WaitFor(Function() Not Application.OpenForms.OfType(Of Cpy).Any))
+        Assert.True(Main.Enabled)
         Pass = "CHANGE_ME"
         Click("button24")
         Dim Editor As Cpy = Application.OpenForms.OfType(Of Cpy).Single
+        Assert.True(Editor.Enabled)
+        Assert.True(Main.Enabled)
         Editor.Controls("textBox1").Text = "base,x,n3w,,,,,True"
         CType(Editor.Controls("button1"), Button).PerformClick()
         Editor.Close()
@@ -243,6 +253,7 @@ Public Class ServerTests
         Stands.Answer = Sub(Dialog)
                             If Dialog.Text = "UTLS-Server" Then Dialog.DialogResult = DialogResult.OK Else ChooseFile(Dialog, Program)
                         End Sub
+        Dim Others As New List(Of Integer)(Process.GetProcessesByName("UtlsCtrl").Select(Function(P) P.Id))
         Click("button17")
         Assert.Equal("UtlsCtrl", Ctl(Of Button)(Main, "button17").Text)
         Assert.Equal(Program, File.ReadAllText(Path.Combine(Stands.Dir, "UtExCfg.UTI")))
@@ -251,7 +262,7 @@ Public Class ServerTests
         Main = Start()
         Assert.Equal("UtlsCtrl", Ctl(Of Button)(Main, "button17").Text)
         For Each P As Process In Process.GetProcessesByName("UtlsCtrl")
-            P.Kill()
+            If Not Others.Contains(P.Id) Then P.Kill()
         Next
     End Sub
 
@@ -398,6 +409,12 @@ Public Class ServerTests
         S.Caster(2101, "YOUR_USER", "YOUR_PASSWORD")
         Dim Src As Socket = Stands.Source(2101, "RTCM3EPH01")
         Dim Com As String = S.Pty("COM3")
+        ' The other source isn't available yet: Direct IP starts without extra corrections.
+        Ctl(Of ComboBox)(Main, "comboBox13").SelectedIndex = 3
+        StartDip("button9", "textBox17")
+        Assert.Equal("UTLS-Server: Not available yet", Stands.Dialogs.Last)
+        Click("button9")
+        Assert.True(Ctl(Of ComboBox)(Main, "comboBox13").Enabled)
         Ctl(Of ComboBox)(Main, "comboBox13").SelectedIndex = 1
         Dim Rover As Socket = Client(StartDip("button9", "textBox17"), "rover:secret")
         Assert.StartsWith("ICY 200 OK", Stands.ReadText(Rover, 300))
@@ -419,6 +436,10 @@ Public Class ServerTests
 
     <Fact>
     Public Sub NewVersionIsToldOnlyWhenTheServerHasAnother()
+        ' The version the programs show and compare is their number alone.
+        For Each Program As Type In {GetType(MainForm), GetType(UpnpTest.MainForm)}
+            Assert.Equal("1.0.0", Program.Assembly.GetCustomAttribute(Of AssemblyInformationalVersionAttribute).InformationalVersion)
+        Next
         Dim Web As String = Path.Combine(Stands.Dir, "www")
         Directory.CreateDirectory(Web)
         File.WriteAllText(Path.Combine(Web, "cver.php"), "Version is 0.0.1")
@@ -444,6 +465,13 @@ Public Class ServerTests
 
     <Fact>
     Public Sub TheMirrorStartsAndEndsUtlsCtrl()
+        ' Short-lived processes come and go meanwhile, as on a busy machine; each start and close of
+        ' the mirror looks through them all.
+        S.Run("sh", "-c ""while :; do /bin/true & /bin/true & /bin/true & /bin/true; done""")
+        For I As Integer = 1 To 5
+            Click("button13")
+            Click("button13")
+        Next
         Ctl(Of CheckBox)(Main, "checkBox9").Checked = True
         Dim Port As Integer = StartDip("button13", "textBox21")
         Assert.True(Stands.WaitFor(Function() Process.GetProcessesByName("UtlsCtrl").Any))

@@ -38,15 +38,16 @@ Public Class Stands
 
     ''' <summary>Caption and text of each modal dialog the code under test opened, in order.</summary>
     Public Shared ReadOnly Dialogs As New List(Of String)
-    ''' <summary>Called with each modal dialog before it is closed, to read or fill it.</summary>
+    ''' <summary>Called with each modal dialog once, to read or answer it as a user would.</summary>
     Public Shared Answer As Action(Of Form)
+    Shared ReadOnly Answered As New List(Of Form)
     Shared Closer As System.Windows.Forms.Timer
 
     ''' <summary>
     ''' Makes this thread the program's UI thread, with the WinForms context Application.Run gives
     ''' (xunit's own would wait, when the test ends, for each event still queued for the form), and
-    ''' from now on, as a user would, closes every modal dialog opened on it, after recording it and
-    ''' handing it to Answer.
+    ''' from now on records each modal dialog opened on it and hands it to Answer; a dialog still open
+    ''' at the next look, such as a message box, is closed as a user would.
     ''' </summary>
     Public Shared Sub WatchDialogs()
         If Not TypeOf SynchronizationContext.Current Is WindowsFormsSynchronizationContext Then SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
@@ -54,10 +55,14 @@ Public Class Stands
         Closer = New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler Closer.Tick, Sub()
                                     For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(X) X.Modal AndAlso X.Visible).ToArray
+                                        If Answered.Contains(F) Then
+                                            F.Close()
+                                            Continue For
+                                        End If
+                                        Answered.Add(F)
                                         Dim Msg As Reflection.FieldInfo = F.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                         Dialogs.Add(F.Text & ": " & If(Msg Is Nothing, "", CStr(Msg.GetValue(F))))
                                         If Answer IsNot Nothing Then Answer(F)
-                                        F.Close()
                                     Next
                                 End Sub
         Closer.Start()

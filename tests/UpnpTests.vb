@@ -1,54 +1,64 @@
 Imports UpnpTest
 
 Public Class UpnpTests
-    ''' <summary>The rules Upnp lists, as MainForm's listBox1 gets them through Rfound.</summary>
-    Shared Function Rules(U As Upnp) As List(Of String)
-        Dim Listed As New List(Of String)
-        Dim Handler As m_Rfound = Sub(Rule) Listed.Add(Rule)
-        AddHandler U.Rfound, Handler
-        U.GetRuleS()
-        RemoveHandler U.Rfound, Handler
-        Return Listed
-    End Function
-
     <Fact>
     Public Sub StartFindsTheGatewayAndTheOtherDeviceAndListsTheRules()
         Using S As New Stands
             S.Router()
             Assert.True(New Upnp().Addrules("TCP", 2101, "Caster"))
-            Stands.WatchDialogs()
-            Dim Main As New MainForm
-            Main.Show()
-            Assert.True(Stands.WaitFor(Function() Main.Controls("label3").Text <> ""))
+            Dim Main As MainForm = Started()
             Assert.Equal("2 UPNP device(s) found", Main.Controls("label3").Text)
             Assert.Equal("Loopback Internet Gateway Device" & vbCrLf & "Stand-in" & vbCrLf & "Router stand-in" & vbCrLf & "SN-LO-1", Main.Controls("label4").Text)
-            Assert.Equal({"Caster - 127.0.0.1 - 2101 - 127.0.0.1 - 2101 - TCP"}, CType(Main.Controls("listBox1"), ListBox).Items.Cast(Of String))
+            Assert.Equal({"Caster - 127.0.0.1 - 2101 - 127.0.0.1 - 2101 - TCP"}, Listed(Main))
 
             Dim Other As String = Nothing
             Stands.Answer = Sub(Dialog) Other = String.Join(";", CType(Dialog.Controls("listBox1"), ListBox).Items.Cast(Of String))
-            CType(Main.Controls("button6"), Button).PerformClick()
+            Click(Main, "button6")
             Assert.Equal("Media server,Stand-in", Other)
             Main.Close()
         End Using
     End Sub
 
+    ''' <summary>MainForm as the program starts it, once its search has ended.</summary>
+    Shared Function Started() As MainForm
+        Stands.WatchDialogs()
+        Dim Main As New MainForm
+        Main.Show()
+        Assert.True(Stands.WaitFor(Function() Main.Controls("label3").Text <> ""))
+        Return Main
+    End Function
+
+    Shared Sub Click(Main As MainForm, Name As String)
+        CType(Main.Controls(Name), Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Shared Function Listed(Main As MainForm) As IEnumerable(Of String)
+        Return CType(Main.Controls("listBox1"), ListBox).Items.Cast(Of String)
+    End Function
+
     <Fact>
-    Public Sub AddMapsTcpAndUdpPortsToThisPcOnlyWhenConfirmed()
+    Public Sub AddMapsAPortToThisPcOnlyWhenConfirmed()
         Using S As New Stands
             S.Router()
-            Dim U As New Upnp
-            For Each Proto As String In {"TCP", "UDP", "Cancelled"}
-                Dim Frm1 As New Form1
-                Frm1.LocIP = U.GetPrivateIP
-                Frm1.Show()
-                CType(Frm1.Controls("comboBox1"), ComboBox).SelectedItem = Proto
-                CType(Frm1.Controls("numericUpDown1"), NumericUpDown).Value = 8080
-                Frm1.Controls("textBox1").Text = "Web " & Proto
-                CType(Frm1.Controls(If(Proto = "Cancelled", "button2", "button1")), Button).PerformClick()
-                If Frm1.ToChange Then U.Addrules(Frm1.Protocol, Frm1.Port, Frm1.Description)
+            Dim Main As MainForm = Started()
+            Dim Shown As String = Nothing
+            For Each Confirm As String In {"button2", "button1"}
+                Stands.Answer = Sub(Dialog)
+                                    If Not TypeOf Dialog Is Form1 Then Return
+                                    Shown = Dialog.Controls("label2").Text
+                                    CType(Dialog.Controls("comboBox1"), ComboBox).SelectedItem = "UDP"
+                                    CType(Dialog.Controls("numericUpDown1"), NumericUpDown).Value = 8080
+                                    Dialog.Controls("textBox1").Text = "Web"
+                                    CType(Dialog.Controls(Confirm), Button).PerformClick()
+                                End Sub
+                Click(Main, "button2")
+                Assert.Equal("127.0.0.1", Shown)
+                If Confirm = "button2" Then Assert.Equal("0", New Upnp().GetRulesCount)
             Next
-            Assert.Equal("2", U.GetRulesCount)
-            Assert.Equal({"Web TCP - 127.0.0.1 - 8080 - 127.0.0.1 - 8080 - TCP", "Web UDP - 127.0.0.1 - 8080 - 127.0.0.1 - 8080 - UDP"}, Rules(U))
+            Assert.Equal({"Web - 127.0.0.1 - 8080 - 127.0.0.1 - 8080 - UDP"}, Listed(Main))
+            Assert.Equal("1", New Upnp().GetRulesCount)
+            Main.Close()
         End Using
     End Sub
 
@@ -59,14 +69,20 @@ Public Class UpnpTests
             Dim U As New Upnp
             U.Addrules("TCP", 8080, "Web")
             U.Addrules("UDP", 5000, "Game")
-            ' Button3Click's parse of the selected line.
-            Dim Fields() As String = Rules(U)(0).Split("-"c)
-            Assert.True(U.RemoveRules(CInt(Fields(2)), Fields(5)))
-            Assert.Equal({"Game - 127.0.0.1 - 5000 - 127.0.0.1 - 5000 - UDP"}, Rules(U))
+            Dim Main As MainForm = Started()
+            Click(Main, "button3")
+            Assert.Equal("Info: Select a rule in the list first.", Stands.Dialogs.Last)
+            CType(Main.Controls("listBox1"), ListBox).SelectedIndex = 0
+            Click(Main, "button3")
+            Assert.Equal({"Game - 127.0.0.1 - 5000 - 127.0.0.1 - 5000 - UDP"}, Listed(Main))
+            Assert.Equal("1", U.GetRulesCount)
 
-            Stands.WatchDialogs()
-            Assert.False(U.RemoveRules(8080, "TCP"))
-            Assert.StartsWith("Error: Can't remove specified rules...", Stands.Dialogs.Single)
+            ' Another client removed it meanwhile.
+            U.RemoveRules(5000, "UDP")
+            CType(Main.Controls("listBox1"), ListBox).SelectedIndex = 0
+            Click(Main, "button3")
+            Assert.Contains(Stands.Dialogs, Function(D) D.StartsWith("Error: Can't remove specified rules..."))
+            Main.Close()
         End Using
     End Sub
 
