@@ -4,28 +4,15 @@ Imports System.IO
 ''' field 7), behind the password dialog.
 ''' </summary>
 Public Class Cpy
-    Inherits System.Windows.Forms.Form
-    Private textBox1 As New System.Windows.Forms.TextBox
-    Private button1 As New System.Windows.Forms.Button
+
     Private ReadOnly CpFile As String = Application.StartupPath & "\Cpy.dat"
 
     Public Sub New()
-        textBox1.Name = "textBox1"
-        textBox1.Multiline = True
-        textBox1.ScrollBars = System.Windows.Forms.ScrollBars.Both
-        textBox1.Location = New System.Drawing.Point(12, 12)
-        textBox1.Size = New System.Drawing.Size(460, 300)
-        button1.Name = "button1"
-        button1.Location = New System.Drawing.Point(397, 320)
-        button1.Text = "Save"
-        AddHandler button1.Click, AddressOf Button1Click
-        AddHandler Me.Load, AddressOf CpyLoad
-        Me.ClientSize = New System.Drawing.Size(484, 355)
-        Me.Controls.AddRange(New Control() {textBox1, button1})
-        Me.Text = "NTRIP users"
+        MyBase.New()
+        InitializeComponent()
     End Sub
 
-    Private Sub CpyLoad(sender As Object, e As EventArgs)
+    Private Sub CpyLoad(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim Ask As New Pwd
         Ask.ShowDialog()
         If Not Ask.IsPwd Then
@@ -33,11 +20,26 @@ Public Class Cpy
             Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             Return
         End If
-        If File.Exists(CpFile) Then textBox1.Text = File.ReadAllText(CpFile)
+        If File.Exists(CpFile) Then
+            Dim Sin As New FileStream(CpFile, FileMode.Open, FileAccess.Read)
+            Dim Sis As New StreamReader(Sin)
+            textBox1.Text = Sis.ReadToEnd
+            Sis.Close()
+            Sis.Dispose()
+            Sin.Dispose()
+        End If
     End Sub
 
-    Private Sub Button1Click(sender As Object, e As EventArgs)
-        Dim Lines As IEnumerable(Of String) = textBox1.Text.Replace(vbCr, "").Split(ChrW(10)).Where(Function(L) L <> "")
-        File.WriteAllText(CpFile, String.Concat(Lines.Select(Function(L) L & vbCrLf)))
+    Private Sub Button1Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' One line a user, each ended by CR LF; empty lines are dropped.
+        Dim Sout As New FileStream(CpFile, FileMode.Create, FileAccess.Write)
+        Dim Sou As New StreamWriter(Sout)
+        For Each Line As String In Split(textBox1.Text.Replace(vbCr, ""), vbLf)
+            If Line <> "" Then Sou.Write(Line & vbCrLf)
+        Next
+        Sou.Close()
+        Sou.Dispose()
+        Sout.Dispose()
     End Sub
+
 End Class

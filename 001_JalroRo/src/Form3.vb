@@ -2,8 +2,6 @@
 ''' Progress of a command script: MxPro is the number of steps, MxValue the steps done.
 ''' </summary>
 Public Class Form3
-    Inherits System.Windows.Forms.Form
-    Private progressBar1 As New System.Windows.Forms.ProgressBar
 
     WriteOnly Property MxPro As Integer
         Set(value As Integer)
@@ -21,11 +19,8 @@ Public Class Form3
     End Property
 
     Public Sub New()
-        progressBar1.Location = New System.Drawing.Point(12, 12)
-        progressBar1.Size = New System.Drawing.Size(260, 20)
-        Me.ClientSize = New System.Drawing.Size(284, 44)
-        Me.Controls.Add(progressBar1)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
-        Me.Text = "Sending commands..."
+        MyBase.New()
+        InitializeComponent()
     End Sub
+
 End Class

@@ -3,19 +3,19 @@ Imports System.IO
 ''' Shows the log file kept beside the program.
 ''' </summary>
 Public Class Form5
-    Inherits System.Windows.Forms.Form
-    Private textBox1 As New System.Windows.Forms.TextBox
 
     Public Sub New()
+        MyBase.New()
+        InitializeComponent()
         Dim LogFile As String = Application.StartupPath & "\Utls.log"
-        textBox1.Name = "textBox1"
-        textBox1.Multiline = True
-        textBox1.ReadOnly = True
-        textBox1.ScrollBars = System.Windows.Forms.ScrollBars.Both
-        textBox1.Dock = System.Windows.Forms.DockStyle.Fill
-        If File.Exists(LogFile) Then textBox1.Text = File.ReadAllText(LogFile)
-        Me.ClientSize = New System.Drawing.Size(600, 400)
-        Me.Controls.Add(textBox1)
-        Me.Text = "Log"
+        If File.Exists(LogFile) Then
+            Dim Sin As New FileStream(LogFile, FileMode.Open, FileAccess.Read)
+            Dim Sis As New StreamReader(Sin)
+            textBox1.Text = Sis.ReadToEnd
+            Sis.Close()
+            Sis.Dispose()
+            Sin.Dispose()
+        End If
     End Sub
+
 End Class

@@ -2,6 +2,23 @@
 Partial Class MainForm
 
     Private components As System.ComponentModel.IContainer
+    Private label1 As System.Windows.Forms.Label
+    Private label2 As System.Windows.Forms.Label
+    Private label3 As System.Windows.Forms.Label
+    Private label4 As System.Windows.Forms.Label
+    Private label5 As System.Windows.Forms.Label
+    Private label6 As System.Windows.Forms.Label
+    Private label7 As System.Windows.Forms.Label
+    Private label8 As System.Windows.Forms.Label
+    Private label9 As System.Windows.Forms.Label
+    Private label10 As System.Windows.Forms.Label
+    Private label11 As System.Windows.Forms.Label
+    Private label12 As System.Windows.Forms.Label
+    Private label13 As System.Windows.Forms.Label
+    Private label14 As System.Windows.Forms.Label
+    Private label15 As System.Windows.Forms.Label
+    Private label16 As System.Windows.Forms.Label
+    Private label17 As System.Windows.Forms.Label
     Private button1 As System.Windows.Forms.Button
     Private button2 As System.Windows.Forms.Button
     Private label46 As System.Windows.Forms.Label
@@ -55,6 +72,23 @@ Partial Class MainForm
     '''
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
+        Me.label1 = New System.Windows.Forms.Label
+        Me.label2 = New System.Windows.Forms.Label
+        Me.label3 = New System.Windows.Forms.Label
+        Me.label4 = New System.Windows.Forms.Label
+        Me.label5 = New System.Windows.Forms.Label
+        Me.label6 = New System.Windows.Forms.Label
+        Me.label7 = New System.Windows.Forms.Label
+        Me.label8 = New System.Windows.Forms.Label
+        Me.label9 = New System.Windows.Forms.Label
+        Me.label10 = New System.Windows.Forms.Label
+        Me.label11 = New System.Windows.Forms.Label
+        Me.label12 = New System.Windows.Forms.Label
+        Me.label13 = New System.Windows.Forms.Label
+        Me.label14 = New System.Windows.Forms.Label
+        Me.label15 = New System.Windows.Forms.Label
+        Me.label16 = New System.Windows.Forms.Label
+        Me.label17 = New System.Windows.Forms.Label
         Me.comboBox1 = New System.Windows.Forms.ComboBox
         Me.comboBox2 = New System.Windows.Forms.ComboBox
         Me.button1 = New System.Windows.Forms.Button
@@ -124,9 +158,129 @@ Partial Class MainForm
         '
         'imageList1: blank placeholders (2 running, 3 paused)
         '
-        For I As Integer = 0 To 3
-            Me.imageList1.Images.Add(New System.Drawing.Bitmap(16, 16))
-        Next
+        Me.imageList1.Images.Add(New System.Drawing.Bitmap(16, 16))
+        Me.imageList1.Images.Add(New System.Drawing.Bitmap(16, 16))
+        Me.imageList1.Images.Add(New System.Drawing.Bitmap(16, 16))
+        Me.imageList1.Images.Add(New System.Drawing.Bitmap(16, 16))
+        '
+        'label1
+        '
+        Me.label1.AutoSize = True
+        Me.label1.Location = New System.Drawing.Point(10, 13)
+        Me.label1.Name = "label1"
+        Me.label1.Text = "Channel 1 :"
+        '
+        'label2
+        '
+        Me.label2.AutoSize = True
+        Me.label2.Location = New System.Drawing.Point(10, 41)
+        Me.label2.Name = "label2"
+        Me.label2.Text = "Channel 2 :"
+        '
+        'label3
+        '
+        Me.label3.AutoSize = True
+        Me.label3.Location = New System.Drawing.Point(10, 98)
+        Me.label3.Name = "label3"
+        Me.label3.Text = "Port :"
+        '
+        'label4
+        '
+        Me.label4.AutoSize = True
+        Me.label4.Location = New System.Drawing.Point(10, 149)
+        Me.label4.Name = "label4"
+        Me.label4.Text = "Extra corr. :"
+        '
+        'label5
+        '
+        Me.label5.AutoSize = True
+        Me.label5.Location = New System.Drawing.Point(10, 203)
+        Me.label5.Name = "label5"
+        Me.label5.Text = "Port :"
+        '
+        'label6
+        '
+        Me.label6.AutoSize = True
+        Me.label6.Location = New System.Drawing.Point(120, 203)
+        Me.label6.Name = "label6"
+        Me.label6.Text = "Max. clients :"
+        '
+        'label7
+        '
+        Me.label7.AutoSize = True
+        Me.label7.Location = New System.Drawing.Point(10, 262)
+        Me.label7.Name = "label7"
+        Me.label7.Text = "Mirror port :"
+        '
+        'label8
+        '
+        Me.label8.AutoSize = True
+        Me.label8.Location = New System.Drawing.Point(120, 262)
+        Me.label8.Name = "label8"
+        Me.label8.Text = "Max. clients :"
+        '
+        'label9
+        '
+        Me.label9.AutoSize = True
+        Me.label9.Location = New System.Drawing.Point(10, 341)
+        Me.label9.Name = "label9"
+        Me.label9.Text = "Caster IP :"
+        '
+        'label10
+        '
+        Me.label10.AutoSize = True
+        Me.label10.Location = New System.Drawing.Point(205, 341)
+        Me.label10.Name = "label10"
+        Me.label10.Text = "Port :"
+        '
+        'label11
+        '
+        Me.label11.AutoSize = True
+        Me.label11.Location = New System.Drawing.Point(10, 365)
+        Me.label11.Name = "label11"
+        Me.label11.Text = "Password :"
+        '
+        'label12
+        '
+        Me.label12.AutoSize = True
+        Me.label12.Location = New System.Drawing.Point(205, 365)
+        Me.label12.Name = "label12"
+        Me.label12.Text = "Mount :"
+        '
+        'label13
+        '
+        Me.label13.AutoSize = True
+        Me.label13.Location = New System.Drawing.Point(10, 389)
+        Me.label13.Name = "label13"
+        Me.label13.Text = "Delay (s) :"
+        '
+        'label14
+        '
+        Me.label14.AutoSize = True
+        Me.label14.Location = New System.Drawing.Point(130, 389)
+        Me.label14.Name = "label14"
+        Me.label14.Text = "Tries :"
+        '
+        'label15
+        '
+        Me.label15.AutoSize = True
+        Me.label15.Location = New System.Drawing.Point(10, 447)
+        Me.label15.Name = "label15"
+        Me.label15.Text = "Server name :"
+        '
+        'label16
+        '
+        Me.label16.AutoSize = True
+        Me.label16.Location = New System.Drawing.Point(205, 447)
+        Me.label16.Name = "label16"
+        Me.label16.Text = "User :"
+        '
+        'label17
+        '
+        Me.label17.AutoSize = True
+        Me.label17.Location = New System.Drawing.Point(190, 471)
+        Me.label17.Name = "label17"
+        Me.label17.Text = "Password :"
         '
         'comboBox1
         '
@@ -586,24 +740,9 @@ Partial Class MainForm
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(860, 535)
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Channel 1 :", .Location = New System.Drawing.Point(10, 13), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Channel 2 :", .Location = New System.Drawing.Point(10, 41), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Port :", .Location = New System.Drawing.Point(10, 98), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Extra corr. :", .Location = New System.Drawing.Point(10, 149), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Port :", .Location = New System.Drawing.Point(10, 203), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Max. clients :", .Location = New System.Drawing.Point(120, 203), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Mirror port :", .Location = New System.Drawing.Point(10, 262), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Max. clients :", .Location = New System.Drawing.Point(120, 262), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Caster IP :", .Location = New System.Drawing.Point(10, 341), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Port :", .Location = New System.Drawing.Point(205, 341), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Password :", .Location = New System.Drawing.Point(10, 365), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Mount :", .Location = New System.Drawing.Point(205, 365), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Delay (s) :", .Location = New System.Drawing.Point(10, 389), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Tries :", .Location = New System.Drawing.Point(130, 389), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Server name :", .Location = New System.Drawing.Point(10, 447), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "User :", .Location = New System.Drawing.Point(205, 447), .AutoSize = True})
-        Me.Controls.Add(New System.Windows.Forms.Label With {.Text = "Password :", .Location = New System.Drawing.Point(190, 471), .AutoSize = True})
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.comboBox1, Me.comboBox2, Me.button1, Me.comboBox4, Me.comboBox3, Me.button2, Me.label46, Me.textBox17,
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.label1, Me.label2, Me.label3, Me.label4, Me.label5, Me.label6, Me.label7, Me.label8, Me.label9,
+            Me.label10, Me.label11, Me.label12, Me.label13, Me.label14, Me.label15, Me.label16, Me.label17,
+            Me.comboBox1, Me.comboBox2, Me.button1, Me.comboBox4, Me.comboBox3, Me.button2, Me.label46, Me.textBox17,
             Me.label37, Me.comboBox8, Me.button9, Me.checkBox3, Me.checkBox10, Me.comboBox13, Me.label47, Me.textBox18,
             Me.comboBox11, Me.button10, Me.checkBox4, Me.checkBox11, Me.textBox21, Me.numericUpDown1, Me.button13, Me.checkBox9,
             Me.label45, Me.textBox16, Me.textBox15, Me.textBox13, Me.textBox14, Me.textBox12, Me.textBox11, Me.comboBox6,

@@ -608,8 +608,7 @@ Partial Public Class MainForm
         AddHandler Chk1.Plost, AddressOf Dip1Plost
         AddHandler Chk2.Plost, AddressOf Dip2Plost
         AddHandler Strm2.ConnectionLost, AddressOf Strm2Lost
-        ' RTCMdec raises NewEph on a thread-pool thread; ExtraCorArData touches controls.
-        AddHandler Extracorr.NewEph, Sub(Dta, Msg) BeginInvoke(New Rtcm.RTCMdec.Tsend(AddressOf ExtraCorArData), Dta, Msg)
+        AddHandler Extracorr.NewEph, AddressOf ExtraCorNewEph
         LedV = New Bitmap(16, 16)
         Lic = TstLic()
         If Lic Then
@@ -619,7 +618,7 @@ Partial Public Class MainForm
             label56.Text = "Unregistered copy: use limited to 1 hour"
             Dim Limit As New System.Windows.Forms.Timer
             Limit.Interval = 3600000
-            AddHandler Limit.Tick, Sub() Me.Close()
+            AddHandler Limit.Tick, AddressOf LimitTick
             Limit.Start()
         End If
         label57.Text = GetDriveSerial()
@@ -629,12 +628,23 @@ Partial Public Class MainForm
         timer1.Start()
     End Sub
 
+    Private Sub LimitTick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Me.Close()
+    End Sub
+
+    Private Sub ExtraCorNewEph(ByVal Dta() As Byte, ByVal Msg As String)
+        ' RTCMdec raises NewEph on a thread-pool thread; ExtraCorArData touches controls.
+        BeginInvoke(New Rtcm.RTCMdec.Tsend(AddressOf ExtraCorArData), Dta, Msg)
+    End Sub
+
     Private Sub Strm2Lost(ByVal sender As Object)
         ' Raised on the reconnection timer's thread once the tries have run out.
-        BeginInvoke(New MethodInvoker(Sub()
-                                          Log = Log & "- Caster 2 connection lost " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
-                                          If button6.Text = "Close" Then Button6Click(Me, Nothing)
-                                      End Sub))
+        BeginInvoke(New MethodInvoker(AddressOf Caster2Lost))
+    End Sub
+
+    Private Sub Caster2Lost()
+        Log = Log & "- Caster 2 connection lost " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine
+        If button6.Text = "Close" Then Button6Click(Me, Nothing)
     End Sub
 
     ' The settings SaveConfig keeps in Utls.cfg, by control name, besides ChkIP and what was running.
@@ -643,48 +653,69 @@ Partial Public Class MainForm
         "textBox16", "textBox15", "textBox13", "textBox14", "textBox12", "textBox11", "comboBox6", "textBox22", "textBox23", "textBox24"}
 
     Private Sub SaveConfig()
-        Dim Cfg As New List(Of String)
+        Dim Sout As New FileStream(Application.StartupPath & "\Utls.cfg", FileMode.Create, FileAccess.Write)
+        Dim Sou As New StreamWriter(Sout)
         For Each Name As String In CfgFields
             Dim C As Control = Controls.Find(Name, True)(0)
-            Cfg.Add(Name & "=" & If(TypeOf C Is CheckBox, CType(C, CheckBox).Checked.ToString, C.Text))
+            If TypeOf C Is CheckBox Then
+                Sou.WriteLine(Name & "=" & CType(C, CheckBox).Checked.ToString)
+            Else
+                Sou.WriteLine(Name & "=" & C.Text)
+            End If
         Next
-        Cfg.Add("ChkIP=" & ChkIP.ToString)
-        Cfg.Add("Serial1=" & serialPort1.IsOpen.ToString)
-        Cfg.Add("Serial2=" & serialPort2.IsOpen.ToString)
-        Cfg.Add("DIP1=" & (button9.Text = "Close").ToString)
-        Cfg.Add("DIP2=" & (button10.Text = "Close").ToString)
-        Cfg.Add("Mirror=" & (button13.Text = "Close").ToString)
-        File.WriteAllLines(Application.StartupPath & "\Utls.cfg", Cfg)
+        Sou.WriteLine("ChkIP=" & ChkIP.ToString)
+        Sou.WriteLine("Serial1=" & serialPort1.IsOpen.ToString)
+        Sou.WriteLine("Serial2=" & serialPort2.IsOpen.ToString)
+        Sou.WriteLine("DIP1=" & (button9.Text = "Close").ToString)
+        Sou.WriteLine("DIP2=" & (button10.Text = "Close").ToString)
+        Sou.WriteLine("Mirror=" & (button13.Text = "Close").ToString)
+        Sou.Close()
+        Sou.Dispose()
+        Sout.Dispose()
     End Sub
 
     Private Sub ReadConfig()
         Dim CfgFile As String = Application.StartupPath & "\Utls.cfg"
         If Not File.Exists(CfgFile) Then Return
         Dim Cfg As New Dictionary(Of String, String)
-        For Each Line As String In File.ReadAllLines(CfgFile)
-            If Line.Contains("=") Then Cfg(Line.Substring(0, Line.IndexOf("="))) = Line.Substring(Line.IndexOf("=") + 1)
-        Next
-        Dim Running As Func(Of String, Boolean) = Function(Key) Cfg.ContainsKey(Key) AndAlso CBool(Cfg(Key))
+        Dim Sin As New FileStream(CfgFile, FileMode.Open, FileAccess.Read)
+        Dim Sis As New StreamReader(Sin)
+        Dim Line As String = Sis.ReadLine
+        Do Until Line Is Nothing
+            Dim Kv() As String = Split(Line, "=", 2)
+            If Kv.Length = 2 Then Cfg(Kv(0)) = Kv(1)
+            Line = Sis.ReadLine
+        Loop
+        Sis.Close()
+        Sis.Dispose()
+        Sin.Dispose()
         ReadingCFG = True
-        For Each Name As String In CfgFields.Where(AddressOf Cfg.ContainsKey)
-            Dim C As Control = Controls.Find(Name, True)(0)
-            If TypeOf C Is CheckBox Then
-                CType(C, CheckBox).Checked = CBool(Cfg(Name))
-            ElseIf TypeOf C Is NumericUpDown Then
-                CType(C, NumericUpDown).Value = CDec(Cfg(Name))
-            Else
-                C.Text = Cfg(Name)
+        For Each Name As String In CfgFields
+            If Cfg.ContainsKey(Name) Then
+                Dim C As Control = Controls.Find(Name, True)(0)
+                If TypeOf C Is CheckBox Then
+                    CType(C, CheckBox).Checked = CBool(Cfg(Name))
+                ElseIf TypeOf C Is NumericUpDown Then
+                    CType(C, NumericUpDown).Value = CDec(Cfg(Name))
+                Else
+                    C.Text = Cfg(Name)
+                End If
             End If
         Next
-        ChkIP = Running("ChkIP")
+        ChkIP = IsOn(Cfg, "ChkIP")
         ReadingCFG = False
-        ' The form is the sender, so the restarts write no log lines.
-        If Running("Serial1") Then Button1Click(Me, Nothing)
-        If Running("Serial2") Then Button2Click(Me, Nothing)
-        If Running("DIP1") Then Button9Click(Me, Nothing)
-        If Running("DIP2") Then Button10Click(Me, Nothing)
-        If Running("Mirror") Then Button13Click(Me, Nothing)
+        ' The form is the sender, so the Direct IP restarts write no log lines (the mirror's does).
+        If IsOn(Cfg, "Serial1") Then Button1Click(Me, Nothing)
+        If IsOn(Cfg, "Serial2") Then Button2Click(Me, Nothing)
+        If IsOn(Cfg, "DIP1") Then Button9Click(Me, Nothing)
+        If IsOn(Cfg, "DIP2") Then Button10Click(Me, Nothing)
+        If IsOn(Cfg, "Mirror") Then Button13Click(Me, Nothing)
     End Sub
+
+    ''' <summary>True when the settings read hold this key set to True.</summary>
+    Private Function IsOn(ByVal Cfg As Dictionary(Of String, String), ByVal Key As String) As Boolean
+        Return Cfg.ContainsKey(Key) AndAlso CBool(Cfg(Key))
+    End Function
 
     Private Sub Button1Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         OpenOrClose(serialPort1, button1, comboBox1, comboBox2)
@@ -724,7 +755,12 @@ Partial Public Class MainForm
             ResetAllConn()
         End If
         If Log <> "" Then
-            File.AppendAllText(Application.StartupPath & "\Utls.log", Log)
+            Dim Sout As New FileStream(Application.StartupPath & "\Utls.log", FileMode.Append, FileAccess.Write)
+            Dim Sou As New StreamWriter(Sout)
+            Sou.Write(Log)
+            Sou.Close()
+            Sou.Dispose()
+            Sout.Dispose()
             Log = ""
         End If
     End Sub

@@ -3,6 +3,8 @@
 Imports System.Threading
 
 Module Example
+    Dim Mount As String
+
     Sub Main(args As String())
         Dim Caster As New Rtcm.NTRIP
         Caster.IpAdr = args(0)
@@ -12,12 +14,21 @@ Module Example
             Return
         End If
         Console.WriteLine(Caster.Table)
-        AddHandler Caster.NtripAccepted, Sub(Sender, Accept, Motif) Console.WriteLine(args(2) & ": " & Accept & " " & Motif)
-        AddHandler Caster.DipRec, Sub(Sender, Dta) Console.WriteLine(Dta.Length & " bytes")
+        Mount = args(2)
+        AddHandler Caster.NtripAccepted, AddressOf Accepted
+        AddHandler Caster.DipRec, AddressOf Received
         Caster.Usr = args(3)
         Caster.Pwd = args(4)
-        Caster.SrcTc = "Nothing;" & args(2)
+        Caster.SrcTc = "Nothing;" & Mount
         If Caster.OpenNtrip() Then Thread.Sleep(10000)
         Caster.CloseDip()
+    End Sub
+
+    Sub Accepted(ByVal sender As Object, ByVal accept As String, ByVal Motif As String)
+        Console.WriteLine(Mount & ": " & accept & " " & Motif)
+    End Sub
+
+    Sub Received(ByVal sender As Object, ByVal Dta() As Byte)
+        Console.WriteLine(Dta.Length & " bytes")
     End Sub
 End Module

@@ -13,9 +13,6 @@ Public Class DirectIP
     Public Event NewConn As NewConnection
     Public Event ArData As ArriveData
     Public Event Clost As ClientLost
-    Public Property channel As String
-    Public Property NtripOnly As Boolean
-    Public Property IsMirror As Boolean
 
     Private Class Client
         Public Skt As Socket
@@ -33,6 +30,36 @@ Public Class DirectIP
     Private MaxCon As Integer = 1
     Private Auth As Boolean
     Private Closed As Boolean
+    Private m_channel As String
+    Private m_NtripOnly As Boolean
+    Private m_IsMirror As Boolean
+
+    Public Property channel() As String
+        Get
+            Return m_channel
+        End Get
+        Set(ByVal value As String)
+            m_channel = value
+        End Set
+    End Property
+
+    Public Property NtripOnly() As Boolean
+        Get
+            Return m_NtripOnly
+        End Get
+        Set(ByVal value As Boolean)
+            m_NtripOnly = value
+        End Set
+    End Property
+
+    Public Property IsMirror() As Boolean
+        Get
+            Return m_IsMirror
+        End Get
+        Set(ByVal value As Boolean)
+            m_IsMirror = value
+        End Set
+    End Property
 
     WriteOnly Property SetMaxCon As Integer
         Set(value As Integer)
@@ -43,7 +70,8 @@ Public Class DirectIP
     ''' <summary>Listens on all addresses; Auth makes NTRIP requests need a Cpy.dat user.</summary>
     Public Sub Start(Port As String, NeedAuth As Boolean)
         Auth = NeedAuth
-        Starter = If(SynchronizationContext.Current, New SynchronizationContext)
+        Starter = SynchronizationContext.Current
+        If Starter Is Nothing Then Starter = New SynchronizationContext
         Listener = New TcpListener(IPAddress.Any, CInt(Port))
         Listener.Start()
         Listener.BeginAcceptSocket(AddressOf Accepted, Nothing)
@@ -67,8 +95,7 @@ Public Class DirectIP
             Clients.Add(Cli)
             Count = Clients.Count
         End SyncLock
-        Dim Address As String = Cli.Name
-        Raise(Sub() RaiseEvent NewConn(Me, Address, Count))
+        Raise(AddressOf RaiseNewConn, Cli.Name, Count)
         Receive(Cli)
     End Sub
 
@@ -106,18 +133,21 @@ Public Class DirectIP
             If Auth Then Cli.Name = Users.Lastclient
             Cli.Ntrip = True
             Send(Cli, Encoding.ASCII.GetBytes("ICY 200 OK" & vbCrLf))
+        ElseIf Text.StartsWith("$GALLARA,CMD") Then
+            Raise(AddressOf RaiseArData, Text, "Admin")
         Else
-            Dim From As String = If(Text.StartsWith("$GALLARA,CMD"), "Admin", Cli.Name)
-            Raise(Sub() RaiseEvent ArData(Me, Text, From))
+            Raise(AddressOf RaiseArData, Text, Cli.Name)
         End If
         Receive(Cli)
     End Sub
 
     ''' <summary>Sends to every client served: NTRIP clients, and raw ones unless NtripOnly.</summary>
     Public Sub SendData(Dta As Byte())
-        Dim Served As Client()
+        Dim Served As New List(Of Client)
         SyncLock Clients
-            Served = Clients.Where(Function(C) C.Ntrip OrElse Not NtripOnly).ToArray
+            For Each Cli As Client In Clients
+                If Cli.Ntrip Or Not m_NtripOnly Then Served.Add(Cli)
+            Next
         End SyncLock
         For Each Cli As Client In Served
             If Not Send(Cli, Dta) Then Drop(Cli)
@@ -140,18 +170,35 @@ Public Class DirectIP
             Count = Clients.Count
         End SyncLock
         Cli.Skt.Close()
-        Raise(Sub() RaiseEvent Clost(Me, Count, Cli.Name))
+        Raise(AddressOf RaiseClost, Count, Cli.Name)
     End Sub
 
-    Private Sub Raise(Handler As Action)
-        If Not Closed Then Starter.Post(Sub(State) Handler(), Nothing)
+    ''' <summary>Hands an event's arguments to the thread that called Start, which raises it.</summary>
+    Private Sub Raise(Handler As SendOrPostCallback, ByVal ParamArray Args() As Object)
+        If Not Closed Then Starter.Post(Handler, Args)
+    End Sub
+
+    Private Sub RaiseNewConn(Args As Object)
+        RaiseEvent NewConn(Me, Args(0), Args(1))
+    End Sub
+
+    Private Sub RaiseArData(Args As Object)
+        RaiseEvent ArData(Me, Args(0), Args(1))
+    End Sub
+
+    Private Sub RaiseClost(Args As Object)
+        RaiseEvent Clost(Me, Args(0), Args(1))
     End Sub
 
     ''' <summary>One line per client: name, address and since when it is connected.</summary>
     Public Function GetTableCon() As String
+        Dim Table As New List(Of String)
         SyncLock Clients
-            Return String.Join(vbNewLine, Clients.Select(Function(C) C.Name & " - " & CType(C.Skt.RemoteEndPoint, IPEndPoint).Address.ToString & " - " & C.Since.ToString))
+            For Each Cli As Client In Clients
+                Table.Add(Cli.Name & " - " & CType(Cli.Skt.RemoteEndPoint, IPEndPoint).Address.ToString & " - " & Cli.Since.ToString)
+            Next
         End SyncLock
+        Return String.Join(vbNewLine, Table)
     End Function
 
     Public Sub CloseAll()
