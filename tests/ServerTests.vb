@@ -338,7 +338,12 @@ Public Class ServerTests
             Dim Script As String = Path.Combine(Stands.Dir, "rate.ucm")
             File.WriteAllText(Script, "$UTCMD,PSE,100" & vbCrLf & "$UTCMD,PARAM,Output rate ?" & vbCrLf & "SET RATE 1" & vbCrLf & "GET POS" & vbCrLf)
             Stands.Answer = Sub(Dialog)
-                                If TypeOf Dialog Is Form4 Then Dialog.Controls("textBox1").Text = "SET RATE 5" Else ChooseFile(Dialog, Script)
+                                If Not TypeOf Dialog Is Form4 Then
+                                    ChooseFile(Dialog, Script)
+                                    Return
+                                End If
+                                Dialog.Controls("textBox1").Text = "SET RATE 5"
+                                CType(Dialog.Controls("button1"), Button).PerformClick()
                             End Sub
             Click("button16")
             Assert.True(Stands.WaitFor(Function() Heard() = "GET POS" & vbCrLf & "SET RATE 5" & vbCrLf & "GET POS" & vbCrLf))

@@ -12,7 +12,10 @@ Public Class UpnpTests
             Assert.Equal({"Caster - 127.0.0.1 - 2101 - 127.0.0.1 - 2101 - TCP"}, Listed(Main))
 
             Dim Other As String = Nothing
-            Stands.Answer = Sub(Dialog) Other = String.Join(";", CType(Dialog.Controls("listBox1"), ListBox).Items.Cast(Of String))
+            Stands.Answer = Sub(Dialog)
+                                Other = String.Join(";", CType(Dialog.Controls("listBox1"), ListBox).Items.Cast(Of String))
+                                CType(Dialog.Controls("button1"), Button).PerformClick()
+                            End Sub
             Click(Main, "button6")
             Assert.Equal("Media server,Stand-in", Other)
             Main.Close()
