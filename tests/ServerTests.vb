@@ -208,6 +208,11 @@ Public Class ServerTests
         Type("textBox23", "admin")
         Type("textBox24", "pw")
         Ctl(Of CheckBox)(Main, "checkBox8").Checked = True
+        ' A browser that leaves before its answer.
+        Dim Gone As Socket = Client(80)
+        Gone.LingerState = New LingerOption(True, 0)
+        Gone.Send(Encoding.ASCII.GetBytes("GET / HTTP/1.0" & vbCrLf & vbCrLf))
+        Gone.Close()
         Using Web As New WebClient
             Dim Page As String = Web.DownloadString("http://127.0.0.1/")
             Assert.Contains("Base 1", Page)
@@ -336,7 +341,7 @@ Public Class ServerTests
             Ctl(Of RadioButton)(Main, "radioButton1").Checked = True
 
             Dim Script As String = Path.Combine(Stands.Dir, "rate.ucm")
-            File.WriteAllText(Script, "$UTCMD,PSE,100" & vbCrLf & "$UTCMD,PARAM,Output rate ?" & vbCrLf & "SET RATE 1" & vbCrLf & "GET POS" & vbCrLf)
+            File.WriteAllText(Script, "$UTCMD,PSE,100" & vbCrLf & "$UTCMD,PARAM,Output rate ?" & vbCrLf & "SET RATE 1" & vbCrLf & "GET POS")
             Stands.Answer = Sub(Dialog)
                                 If Not TypeOf Dialog Is Form4 Then
                                     ChooseFile(Dialog, Script)
@@ -376,6 +381,8 @@ Public Class ServerTests
         Using Rx As FileStream = Stands.Receiver(Ch1)
             Dim Heard As Func(Of String) = Stands.Listen(Rx)
             Dim Raw As Socket = Client(Port)
+            Raw.Send(Encoding.ASCII.GetBytes("hello" & vbCrLf))
+            Stands.Pump(0.5)
             Raw.Send(Encoding.ASCII.GetBytes("$PASHS,"))
             Raw.Send(Encoding.ASCII.GetBytes("RST" & vbCrLf))
             Assert.True(Stands.WaitFor(Function() Heard() = "$PASHS,RST" & vbCrLf))
@@ -386,6 +393,12 @@ Public Class ServerTests
             Assert.True(Stands.WaitFor(Function() Logged().Contains("Refused data fm :127.0.0.1")))
             Assert.Equal("$PASHS,RST" & vbCrLf, Heard())
         End Using
+        ' Accepted commands while the receiver's port is closed are refused too.
+        Click("button9")
+        Ctl(Of CheckBox)(Main, "checkBox3").Checked = True
+        Click("button1")
+        Client(StartDip("button9", "textBox17")).Send(Encoding.ASCII.GetBytes("$PASHS,POS" & vbCrLf))
+        Assert.True(Stands.WaitFor(Function() Logged().Contains("Receive data DIP1 fm : 127.0.0.1 $PASHS,POS")))
     End Sub
 
     <Fact>
@@ -407,6 +420,33 @@ Public Class ServerTests
         End Using
         Assert.True(Stands.WaitFor(Function() Logged().Contains("- Caster 2 connection lost")))
         Assert.True(Ctl(Of TextBox)(Main, "textBox16").Enabled)
+
+        ' Lost again, now to a caster that never answers: two tries (Tries 1) again, one at a time,
+        ' each closed after its 5 s wait.
+        Type("textBox15", S.Caster().ToString)
+        Click("button6")
+        S.Started.Last.Kill()
+        S.Started.Last.WaitForExit(5000)
+        Dim Silent As New TcpListener(IPAddress.Loopback, CInt(Ctl(Of TextBox)(Main, "textBox15").Text))
+        Silent.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
+        Silent.Start()
+        Using Rx As FileStream = Stands.Receiver(Ch1)
+            Assert.True(Stands.WaitFor(Function()
+                                           Rx.Write({1, 2, 3}, 0, 3)
+                                           Rx.Flush()
+                                           Return Ctl(Of Button)(Main, "button6").Text = "Connect"
+                                       End Function, 30))
+        End Using
+        Dim Tries As New List(Of Socket)
+        While Silent.Pending
+            Tries.Add(Silent.AcceptSocket())
+        End While
+        Assert.Equal(2, Tries.Count)
+        For Each Try1 As Socket In Tries
+            Assert.StartsWith("SOURCE srcpwd UTLS", Stands.ReadText(Try1, 300))
+            Assert.True(Closed(Try1))
+        Next
+        Silent.Stop()
     End Sub
 
     <Fact>

@@ -70,7 +70,7 @@ Public Class UpnpTests
         Using S As New Stands
             S.Router()
             Dim U As New Upnp
-            U.Addrules("TCP", 8080, "Web")
+            U.Addrules("TCP", 8080, "Web - admin")
             U.Addrules("UDP", 5000, "Game")
             Dim Main As MainForm = Started()
             Click(Main, "button3")

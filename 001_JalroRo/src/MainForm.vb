@@ -353,6 +353,8 @@ Partial Public Class MainForm
         ' Treat CR erase it
 
         FileCmd = FileCmd.Replace(Chr(13), "")
+        ' The loop leaves out the element after the last line feed, so a last line without one gets it.
+        If FileCmd <> "" And Not FileCmd.EndsWith(Chr(10)) Then FileCmd = FileCmd & Chr(10)
 
         Dim ListCmd() As String = FileCmd.Split(Chr(10))
         Dim ListParam() As String
@@ -521,13 +523,14 @@ Partial Public Class MainForm
             MgtCmd(Cmd)
         Else
             MsgDp1 = MsgDp1 & Cmd
-            ' Fragments build up until the buffer starts with "$" and ends with LF. The whole
-            ' block is then forwarded once, and the buffer is cleared whether or not the checkbox
-            ' allows forwarding.
+            ' A fragment that starts no command is dropped. Fragments build up until the buffer
+            ' starts with "$" and ends with LF. The whole block is then forwarded once, and the
+            ' buffer is cleared whether or not the checkbox allows forwarding.
+            If Not MsgDp1.StartsWith("$") Then MsgDp1 = ""
             If MsgDp1.StartsWith("$") And MsgDp1.EndsWith(Chr(10)) Then
                 Log = Log & "- Command receive fm : " + Sfm + vbNewLine & "On : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine & MsgDp1
 
-                If checkBox3.Checked Then
+                If checkBox3.Checked And serialPort1.IsOpen Then
                     serialPort1.Write(MsgDp1)
                     Log = Log & "Accepted" & vbNewLine
                 Else
@@ -561,9 +564,10 @@ Partial Public Class MainForm
         Else
             MsgDp2 = MsgDp2 & Cmd
             ' Same buffering rule as channel 1, with checkBox4 gating forwarding to serialPort2.
+            If Not MsgDp2.StartsWith("$") Then MsgDp2 = ""
             If MsgDp2.StartsWith("$") And MsgDp2.EndsWith(Chr(10)) Then
                 Log = Log & "- Command receive fm : " + Sfm + vbNewLine & "On : " & DateAndTime.Now.ToLongDateString & " " & DateAndTime.Now.ToLongTimeString & vbNewLine & MsgDp2
-                If checkBox4.Checked Then
+                If checkBox4.Checked And serialPort2.IsOpen Then
                     serialPort2.Write(MsgDp2)
                     Log = Log & "Accepted" & vbNewLine
                 Else

@@ -59,12 +59,18 @@ Public Class NtripChk
             Dim Fields As String() = itm.Split(","c)
             If Fields.Length > 7 AndAlso Fields(0) = user Then
                 St4 = Fields
-                If St4(2) = psd And CBool(St4(7)) Then
+                ' A record whose enabled field is no boolean counts as not enabled.
+                Dim Enabled As Boolean = False
+                Try
+                    Enabled = CBool(St4(7))
+                Catch ex As InvalidCastException
+                End Try
+                If St4(2) = psd And Enabled Then
                     m_LastClient = St4(0)
                     Return True
                 End If
                 m_LastClient = St4(0)
-                If Not CBool(St4(7)) Then
+                If Not Enabled Then
                     m_Motif = "Unauthorized"
                 Else
                     m_Motif = "Bad Password"

@@ -71,11 +71,11 @@ If (index=-1) Then
  Return
  End If
  L_str=listBox1.Items(index).ToString()
-' For "Web - x - 8080 - y - 8080 - TCP", tmp(2) is " 8080 " and tmp(5) is " TCP"; a hyphen inside
-' any field shifts these indexes.
+' For "Web - x - 8080 - y - 8080 - TCP", the external port is " 8080 " and the protocol " TCP",
+' counted from the end, since the description before them may hold hyphens.
 tmp=L_str.Split("-"c )
 Try
-UpnpClass.RemoveRules(CInt(tmp(2)),tmp(5))
+UpnpClass.RemoveRules(CInt(tmp(tmp.Length-4)),tmp(tmp.Length-1))
 Catch
 	MsgBox("Can't remove this rule !",MsgBoxStyle.Critical,"RouterCFG")
  Return

@@ -142,6 +142,7 @@ Public Class NTRIP
         Try
             client.Connect(remoteEP)
         Catch ex As SocketException
+            client.Close()
             Return False
         End Try
 
@@ -301,7 +302,11 @@ Public Class NTRIP
                     End If
                 End If
 
+            Else
+                Watchdog.Start()
             End If
+        Catch ex As SocketException
+            Watchdog.Start()
         Catch ex As Exception
         End Try
 
@@ -337,7 +342,7 @@ Public Class NTRIP
         If _Rsynch Then
             _Rsynch = False
             Thread.Sleep(1500)
-            ReadSynch.Abort()
+            If ReadSynch IsNot Nothing Then ReadSynch.Abort()
             _Rsynch = True
         End If
 
@@ -352,12 +357,17 @@ Public Class NTRIP
 
     Private Sub HasSendForAuth(ByVal Asynchresult As IAsyncResult)
         Dim ret As Integer
-        Client = CType(Asynchresult.AsyncState, Socket)
-        ret = Client.EndSend(Asynchresult)
-        If ret <> 0 Then
-            ' Wait for the reply.
-            Client.BeginReceive(ClientBfr, 0, ClientBfr.Length, SocketFlags.None, AddressOf ConnAuth, Client)
-        End If
+        Try
+            Client = CType(Asynchresult.AsyncState, Socket)
+            ret = Client.EndSend(Asynchresult)
+            If ret <> 0 Then
+                ' Wait for the reply.
+                Client.BeginReceive(ClientBfr, 0, ClientBfr.Length, SocketFlags.None, AddressOf ConnAuth, Client)
+            End If
+        Catch ex As SocketException
+            Watchdog.Start()
+        Catch
+        End Try
     End Sub
 
     Private Sub RegularSend(AsynchResult As IAsyncResult)

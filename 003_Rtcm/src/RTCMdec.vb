@@ -123,6 +123,7 @@ Public Class RTCMdec
             Serial1.Open()
         Catch
             MsgBox("Unable to connect 2nd Serial for Extra. Corr.", MsgBoxStyle.Critical + vbOKOnly, Pname)
+            ExtraCorr.CloseDip()
             Return False
         End Try
         TMR.Interval = RefreshEph * 1000
@@ -288,7 +289,7 @@ Public Class RTCMdec
             Exit Sub
         End Try
 
-        ResourceText.Replace(vbCr, "")
+        ResourceText = ResourceText.Replace(vbCr, "")
         TabRcv = ResourceText.Split(vbLf)
         Sv = 0
         For Each TheData In TabRcv

@@ -28,23 +28,30 @@ Class CasterConn
 
     'reconnection try
     Private Sub TimerFired(ByVal sender As System.Object, ByVal e As System.Timers.ElapsedEventArgs)
-        ' Static, so the count of failed tries survives between timer ticks, and a successful
-        ' connect resets it.
+        ' Static, so the count of failed tries survives between timer ticks; a successful
+        ' connect or giving up resets it.
         Static num_reconn As System.Int32
 
-        If Connect() Then
-            Tmr.Enabled = False
-            num_reconn = 0
-            Exit Sub
-        End If
+        ' A tick that comes while an earlier try is still connecting is skipped.
+        If Not Monitor.TryEnter(Tmr) Then Exit Sub
+        Try
+            If Connect() Then
+                Tmr.Enabled = False
+                num_reconn = 0
+                Exit Sub
+            End If
 
-        num_reconn += 1
-        ' Raised only after more than m_MaxReconn failed tries, so with 3 the fourth failure stops
-        ' the timer.
-        If num_reconn > m_MaxReconn Then
-            Tmr.Enabled = False
-            RaiseEvent ConnectionLost(Me)
-        End If
+            num_reconn += 1
+            ' Raised only after more than m_MaxReconn failed tries, so with 3 the fourth failure stops
+            ' the timer.
+            If num_reconn > m_MaxReconn Then
+                Tmr.Enabled = False
+                num_reconn = 0
+                RaiseEvent ConnectionLost(Me)
+            End If
+        Finally
+            Monitor.Exit(Tmr)
+        End Try
     End Sub 'TimerFired
 
     'Sending to caster the station IP
@@ -86,33 +93,40 @@ Class CasterConn
             'Sending mntpt and pass
             Cbutil.Send(bfr)
         Catch ex As SocketException
+            Cbutil.Close()
             ConnectionOpen = False
             Return False
         End Try
         chrono.Start()
         '--------- Get Caster reply and require new connection  -----------------------------------------
-        While (Cbutil.ReceiveBufferSize() <= 1) And (chrono.ElapsedMilliseconds <= 5000)
-            System.Windows.Forms.Application.DoEvents()
+        ' Only the window's thread pumps its events; a timed retry runs on a pool thread.
+        While (Cbutil.Available < 1) And (chrono.ElapsedMilliseconds <= 5000)
+            If Not Thread.CurrentThread.IsThreadPoolThread Then System.Windows.Forms.Application.DoEvents()
         End While
         chrono.Stop()
-        ReDim bfr(CInt(Cbutil.ReceiveBufferSize) - 1)
-        'Receiving refuse or Ok message 
-        Cbutil.Receive(bfr)
+        ReDim bfr(Cbutil.Available - 1)
+        'Receiving refuse or Ok message; no reply, or a dropped link, counts as a refusal
+        Try
+            If bfr.Length > 0 Then Cbutil.Receive(bfr)
+        Catch ex As SocketException
+        End Try
         ' Any reply containing OK, in any letter case, counts as accepted.
         If InStr(System.Text.Encoding.ASCII.GetString(bfr).ToUpper(), "OK") Then
             'sendinitialisation accepted 
             ConnectionOpen = True ' remember connection opening
+            If Skt IsNot Nothing Then Skt.Close()
             Skt = Cbutil ' remember socket
             ' Cleared so a later refusal shows its message again.
             Autoreconntry = False
             Return True ' return accepted reply
         Else
             ConnectionOpen = False ' remember connection closed
+            Cbutil.Close()
             ' No dialog during timed retries, only on a direct connect.
             If Autoreconntry = False Then
                 MsgBox("Connection refused" & vbCrLf & System.Text.Encoding.ASCII.GetString(bfr), MsgBoxStyle.Critical, Pname)
             End If
-            Application.DoEvents()
+            If Not Thread.CurrentThread.IsThreadPoolThread Then Application.DoEvents()
             Return False ' return refused reply
         End If
 
@@ -140,7 +154,7 @@ Class CasterConn
 
     'send Correction
     Public Function SendCorr(ByVal toSend As Byte()) As Boolean
-        If Skt.Connected = True Then
+        If Skt IsNot Nothing AndAlso Skt.Connected = True Then
             Try
                 Skt.Send(toSend)
             Catch ex As Exception
@@ -169,12 +183,14 @@ Class CasterConn
     'force close connection
     Public Function CloseConnection() As Boolean
 
-        If Skt.Connected = True Then
+        If Skt IsNot Nothing AndAlso Skt.Connected = True Then
             Skt.Close()
             ConnectionOpen = False
             Tmr.Enabled = False
             Return True
         Else
+            If Skt IsNot Nothing Then Skt.Close()
+            ConnectionOpen = False
             Tmr.Enabled = False
             Return False
         End If

@@ -116,7 +116,7 @@ Friend Class IPmail
 
         Dim msys As System.Net.Mail.MailMessage
         msys = New System.Net.Mail.MailMessage(usrfrom, usrto, subj, Msg)
-        For i = 1 To Dest.Length - 4
+        For i = 1 To Dest.Length - 1
             ' Recipients the MailMessage rejects are skipped silently.
             Try
                 msys.To.Add(Dest(i))
@@ -137,6 +137,9 @@ Friend Class IPmail
         Catch e As Exception
             MessageBox.Show(e.Message)
             Return False
+        Finally
+            msys.Dispose()
+            client.Dispose()
         End Try
 
         Return True
@@ -158,9 +161,10 @@ Friend Class IPmail
         Prt = CInt(tmpstr(3))
         Pwd = tmpstr(2)
         Mluser = tmpstr(4)
-        ' Ssl is only ever set to True here, so a later config with "FALSE" keeps an earlier True.
         If tmpstr(5).ToUpper = "TRUE" Then
             Ssl = True
+        Else
+            Ssl = False
         End If
 
         ReDim Dest(tmpstr.Length - 6)

@@ -146,56 +146,66 @@ Friend Class WebRst
 
         If WebSvr Is Nothing Then Exit Sub
         Listener = result.AsyncState
-        Context = Listener.EndGetContext(result)
-        Request = Context.Request
-        Dim CliIp As String
+        Try
+            Context = Listener.EndGetContext(result)
+        Catch ex As Exception
+            ' The listener was stopped meanwhile.
+            Exit Sub
+        End Try
+        Try
+            Request = Context.Request
+            Dim CliIp As String
 
-        CliIp = Request.RemoteEndPoint.Address.ToString
-        If Request.QueryString.AllKeys.Length = 0 Then
-            ' return the base page
-            Buffer = System.Text.Encoding.UTF8.GetBytes(BuildPage())
-        Else
-            userName = Request.QueryString.GetValues("Usr")
-            Pwd = Request.QueryString.GetValues("Pwd")
-            If userName IsNot Nothing AndAlso Pwd IsNot Nothing AndAlso userName(0) = m_Usr And Pwd(0) = m_Pwd Then
-                RaiseEvent RstDem(Me, CliIp)
-                strResp = "<html>" & vbNewLine
-                strResp &= "<head>" & vbNewLine
-                strResp &= "<meta content=""text/html; charset=ISO-8859-1"""
-                strResp &= "http-equiv=""content-type""><meta http-equiv =""refresh"" content=""5;URL=window.history.back()"">" & vbNewLine
-                strResp &= "<title></title>" & vbNewLine
-                strResp &= "</head>" & vbNewLine
-                strResp &= "<body" & vbNewLine
-                strResp &= "style=""color: rgb(0, 0, 0); background-color: rgb(153, 255, 255);"" alink=""#000099"" link=""#000099"" vlink=""#990099"">"
-                strResp &= "<div style=""text-align: center;""><big style=""text-decoration: underline; color: rgb(51, 102, 255);""><big"
-                strResp &= " style=""font-style: italic;""><big><span style=""font-weight: bold;"">UtlsServer</span></big></big></big><br>"
-                strResp &= "</div>" & vbNewLine
-                strResp &= "<br><br><big><span style=""font-weight: bold;"">Server reset done !</span></big><br><br>"
-                strResp &= "<span style=""font-weight: bold;"">Please wait a minute before trying a New DIP connection.</span><br><br></body>" & vbNewLine
-                strResp &= "</html>" & vbNewLine
-                Buffer = System.Text.Encoding.UTF8.GetBytes(strResp)
-
+            CliIp = Request.RemoteEndPoint.Address.ToString
+            If Request.QueryString.AllKeys.Length = 0 Then
+                ' return the base page
+                Buffer = System.Text.Encoding.UTF8.GetBytes(BuildPage())
             Else
-                strResp = "<html>" & vbNewLine
-                strResp &= "<head>" & vbNewLine
-                strResp &= "<meta content=""text/html; charset=ISO-8859-1"""
-                strResp &= "http-equiv=""content-type"">" & vbNewLine
-                strResp &= "<meta http-equiv =""refresh"" content=""5;URL=window.history.back()"">"
-                strResp &= "<title></title>" & vbNewLine
-                strResp &= "</head><body>" & vbNewLine
-                strResp &= "<big><big><big><span style=""font-weight: bold;"">http ERROR 401 Unauthorized.</span></big></big></big><br>"
-                strResp &= "<br><big style=""font-weight: bold;"">Check user name and password</big><br>" & vbNewLine
-                strResp &= "</body>" & vbNewLine
-                strResp &= "</html>" & vbNewLine
+                userName = Request.QueryString.GetValues("Usr")
+                Pwd = Request.QueryString.GetValues("Pwd")
+                If userName IsNot Nothing AndAlso Pwd IsNot Nothing AndAlso userName(0) = m_Usr And Pwd(0) = m_Pwd Then
+                    RaiseEvent RstDem(Me, CliIp)
+                    strResp = "<html>" & vbNewLine
+                    strResp &= "<head>" & vbNewLine
+                    strResp &= "<meta content=""text/html; charset=ISO-8859-1"""
+                    strResp &= "http-equiv=""content-type""><meta http-equiv =""refresh"" content=""5;URL=window.history.back()"">" & vbNewLine
+                    strResp &= "<title></title>" & vbNewLine
+                    strResp &= "</head>" & vbNewLine
+                    strResp &= "<body" & vbNewLine
+                    strResp &= "style=""color: rgb(0, 0, 0); background-color: rgb(153, 255, 255);"" alink=""#000099"" link=""#000099"" vlink=""#990099"">"
+                    strResp &= "<div style=""text-align: center;""><big style=""text-decoration: underline; color: rgb(51, 102, 255);""><big"
+                    strResp &= " style=""font-style: italic;""><big><span style=""font-weight: bold;"">UtlsServer</span></big></big></big><br>"
+                    strResp &= "</div>" & vbNewLine
+                    strResp &= "<br><br><big><span style=""font-weight: bold;"">Server reset done !</span></big><br><br>"
+                    strResp &= "<span style=""font-weight: bold;"">Please wait a minute before trying a New DIP connection.</span><br><br></body>" & vbNewLine
+                    strResp &= "</html>" & vbNewLine
+                    Buffer = System.Text.Encoding.UTF8.GetBytes(strResp)
 
-                Buffer = System.Text.Encoding.UTF8.GetBytes(strResp)
+                Else
+                    strResp = "<html>" & vbNewLine
+                    strResp &= "<head>" & vbNewLine
+                    strResp &= "<meta content=""text/html; charset=ISO-8859-1"""
+                    strResp &= "http-equiv=""content-type"">" & vbNewLine
+                    strResp &= "<meta http-equiv =""refresh"" content=""5;URL=window.history.back()"">"
+                    strResp &= "<title></title>" & vbNewLine
+                    strResp &= "</head><body>" & vbNewLine
+                    strResp &= "<big><big><big><span style=""font-weight: bold;"">http ERROR 401 Unauthorized.</span></big></big></big><br>"
+                    strResp &= "<br><big style=""font-weight: bold;"">Check user name and password</big><br>" & vbNewLine
+                    strResp &= "</body>" & vbNewLine
+                    strResp &= "</html>" & vbNewLine
 
+                    Buffer = System.Text.Encoding.UTF8.GetBytes(strResp)
+
+                End If
             End If
-        End If
-        Response = Context.Response
-        Response.ContentLength64 = Buffer.Length
-        Response.OutputStream.Write(Buffer, 0, Buffer.Length)
-        Response.Close()
+            Response = Context.Response
+            Response.ContentLength64 = Buffer.Length
+            Response.OutputStream.Write(Buffer, 0, Buffer.Length)
+            Response.Close()
+        Catch ex As Exception
+            ' The client left, or the page could not be built: the next request is still served.
+            Context.Response.Abort()
+        End Try
         Listener.BeginGetContext(New AsyncCallback(AddressOf ProcessRequest), WebSvr)
 
     End Sub
