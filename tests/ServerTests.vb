@@ -401,6 +401,17 @@ Public Class ServerTests
         Assert.True(Stands.WaitFor(Function() Logged().Contains("Receive data DIP1 fm : 127.0.0.1 $PASHS,POS")))
     End Sub
 
+    ''' <summary>Feeds channel 1's receiver until caster 2 gives up and its button shows Connect again.</summary>
+    Function FedUntilCaster2GivesUp(Ch1 As String) As Boolean
+        Using Rx As FileStream = Stands.Receiver(Ch1)
+            Return Stands.WaitFor(Function()
+                                      Rx.Write({1, 2, 3}, 0, 3)
+                                      Rx.Flush()
+                                      Return Ctl(Of Button)(Main, "button6").Text = "Connect"
+                                  End Function, 20)
+        End Using
+    End Function
+
     <Fact>
     Public Sub Caster2LossIsLoggedAndTheButtonReturnsToConnect()
         Dim Ch1 As String = Receiver()
@@ -411,13 +422,7 @@ Public Class ServerTests
         Click("button6")
         Assert.Equal("Close", Ctl(Of Button)(Main, "button6").Text)
         S.Started.Last.Kill()
-        Using Rx As FileStream = Stands.Receiver(Ch1)
-            Assert.True(Stands.WaitFor(Function()
-                                           Rx.Write({1, 2, 3}, 0, 3)
-                                           Rx.Flush()
-                                           Return Ctl(Of Button)(Main, "button6").Text = "Connect"
-                                       End Function, 20))
-        End Using
+        Assert.True(FedUntilCaster2GivesUp(Ch1))
         Assert.True(Stands.WaitFor(Function() Logged().Contains("- Caster 2 connection lost")))
         Assert.True(Ctl(Of TextBox)(Main, "textBox16").Enabled)
 
@@ -430,13 +435,7 @@ Public Class ServerTests
         Dim Silent As New TcpListener(IPAddress.Loopback, CInt(Ctl(Of TextBox)(Main, "textBox15").Text))
         Silent.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         Silent.Start()
-        Using Rx As FileStream = Stands.Receiver(Ch1)
-            Assert.True(Stands.WaitFor(Function()
-                                           Rx.Write({1, 2, 3}, 0, 3)
-                                           Rx.Flush()
-                                           Return Ctl(Of Button)(Main, "button6").Text = "Connect"
-                                       End Function, 30))
-        End Using
+        Assert.True(FedUntilCaster2GivesUp(Ch1))
         Dim Tries As New List(Of Socket)
         While Silent.Pending
             Tries.Add(Silent.AcceptSocket())
