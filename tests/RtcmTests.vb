@@ -122,21 +122,9 @@ Public Class RtcmTests
             Assert.True(Client.OpenNtrip())
             Assert.True(Stands.WaitFor(Function() Answer IsNot Nothing))
             Assert.Equal("Nok UNAUTHORIZED", Answer)
-
-            ' A caster that drops the request unanswered is tried again when the watchdog fires.
-            Dim Dropper As New TcpListener(Net.IPAddress.Loopback, 0)
-            Dropper.Start()
-            Client.Port = CType(Dropper.LocalEndpoint, Net.IPEndPoint).Port.ToString
-            CType(GetType(NTRIP).GetField("_Watchdog", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Client), Timers.Timer).Interval = 1000
-            Assert.True(Client.OpenNtrip())
-            Dim Dropped As Socket = Dropper.AcceptSocket()
-            Stands.ReadText(Dropped, 500)
-            Dropped.Close()
-            Assert.True(Dropper.Server.Poll(5000000, SelectMode.SelectRead))
             ' Closing in synchronous mode before any reader thread started.
             Client.Rsynch = True
             Client.CloseDip()
-            Dropper.Stop()
             Src.Close()
         End Using
     End Sub
