@@ -34,17 +34,14 @@ Public Partial Class MainForm
 	Public Sub Button1Click(sender As Object, e As EventArgs)
 ' Each rule arrives through MrFound, which appends, so the list has to be cleared first.
 listBox1.Items.Clear
-Dim S As String
 Dim Okup As Boolean
-S=UpnpClass.GetRulesCount 
-    	Dim rules(CInt(S)) As String
 
 Okup=UpnpClass.GetRuleS
 If (Okup=False) Then
 	MsgBox ("No rules found",MsgBoxStyle.Information,"Infos")
 	Return
 End If
-S=CStr(UpnpClass.GetLst)
+UpnpClass.GetLst
 	label1.Text =("There is " & UpnpClass.GetRulesCount & " rules already defined")
 	End Sub
 	'				**************

@@ -108,7 +108,7 @@ Function GetRuleS As Boolean
 
 	Dim PortMapping As IStaticPortMappingCollection
 	Dim cntTmp As Integer
-	Dim cnt As IStaticPortMapping
+	Dim Rule As IStaticPortMapping
 	Dim Txt As String
 	PortMapping = autoClass.StaticPortMappingCollection
 	Try
@@ -121,9 +121,9 @@ Function GetRuleS As Boolean
 		Return False
 	Else	
 		Try
-			For Each cnt In PortMapping				
-				Txt=cnt.Description & " - " & cnt.ExternalIPAddress.ToString & " - " & cnt.ExternalPort.ToString & " - " & _
-			    cnt.InternalClient.ToString & " - " & cnt.InternalPort.ToString & " - " & cnt.Protocol			   
+			For Each Rule In PortMapping				
+				Txt=Rule.Description & " - " & Rule.ExternalIPAddress.ToString & " - " & Rule.ExternalPort.ToString & " - " & _
+			    Rule.InternalClient.ToString & " - " & Rule.InternalPort.ToString & " - " & Rule.Protocol			   
 			RaiseEvent Rfound(Txt)
 			Next
 		
@@ -170,7 +170,6 @@ End Function
 	Function GetPrivateIP As String
 		Dim Adrs As String=""
 		Dim Adrs2 As IPAddress()
-		Dim NomDns As String="" 
 		Adrs2 = System.Net.Dns.GetHostAddresses(System.Net.Dns.GetHostName)   
 		' Each IPv4 address overwrites the previous one, so the last one listed wins; the result
 		' is "" when the host has none.
@@ -179,7 +178,6 @@ End Function
                Adrs = Adrs2r.ToString()                   
             End If
         Next
-        NomDns=System.Net.Dns.GetHostName
 		Return Adrs
 	End Function
 
