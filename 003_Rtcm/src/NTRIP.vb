@@ -111,13 +111,12 @@ Public Class NTRIP
     Public Function GetTable() As Boolean
 
         Dim addressIP As System.Net.IPHostEntry
-        Dim iello As Integer = 0
+        Dim AdrIdx As Integer = 0
         Try
             addressIP = System.Net.Dns.GetHostEntry(_Ipadr)
-            If addressIP.AddressList.Length > 1 Then iello = 1
-            For iello = 0 To addressIP.AddressList.Length - 1
-                If addressIP.AddressList(iello).AddressFamily = AddressFamily.InterNetwork Then
-                    _Ipadr = addressIP.AddressList(iello).ToString
+            For AdrIdx = 0 To addressIP.AddressList.Length - 1
+                If addressIP.AddressList(AdrIdx).AddressFamily = AddressFamily.InterNetwork Then
+                    _Ipadr = addressIP.AddressList(AdrIdx).ToString
                 End If
             Next
         Catch ex As Exception
@@ -146,8 +145,8 @@ Public Class NTRIP
             Return False
         End Try
 
-        Dim fin As Integer = 0
-        Dim fine As Integer = 0
+        Dim ElapsedMs As Integer = 0
+        Dim EndPos As Integer = 0
         Dim dta() As Byte = Nothing
         Dim resp As String = ""
         Dim depart As Date = Date.Now
@@ -155,14 +154,14 @@ Public Class NTRIP
             "User-Agent: NTRIP TorriRixGPS/V-1.3" & vbCrLf &
             "Host: " & _Ipadr & vbCrLf & vbCrLf
         client.Send(System.Text.Encoding.ASCII.GetBytes(req))
-        Do Until fine <> 0 Or fin > 10000
+        Do Until EndPos <> 0 Or ElapsedMs > 10000
             Try
                 ReDim dta(client.Available)
                 resp = resp & Encoding.ASCII.GetString(dta, 0, client.Receive(dta))
-                fine = InStr(resp, "END")
+                EndPos = InStr(resp, "END")
             Catch
             End Try
-            fin = CInt(Date.Now.Subtract(depart).TotalMilliseconds)
+            ElapsedMs = CInt(Date.Now.Subtract(depart).TotalMilliseconds)
             Thread.Sleep(100)
         Loop
         client.Close()
@@ -203,17 +202,16 @@ Public Class NTRIP
 
     Public Function OpenNtrip() As Boolean
         Dim RemEp As IPEndPoint
-        Dim iello As Integer = 0
+        Dim AdrIdx As Integer = 0
         Dim setOfAddress As System.Net.IPHostEntry
 
 
         Try
             setOfAddress = System.Net.Dns.GetHostEntry(_Ipadr)
 
-            If setOfAddress.AddressList.Length > 1 Then iello = 1
-            For iello = 0 To setOfAddress.AddressList.Length - 1
-                If setOfAddress.AddressList(iello).AddressFamily = AddressFamily.InterNetwork Then
-                    _Ipadr = setOfAddress.AddressList(iello).ToString
+            For AdrIdx = 0 To setOfAddress.AddressList.Length - 1
+                If setOfAddress.AddressList(AdrIdx).AddressFamily = AddressFamily.InterNetwork Then
+                    _Ipadr = setOfAddress.AddressList(AdrIdx).ToString
                 End If
             Next
 

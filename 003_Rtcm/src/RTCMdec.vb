@@ -145,8 +145,7 @@ Public Class RTCMdec
         Dim B8 As Byte
         Dim DtaCorrige() As Byte
         Dim Idx As Integer
-        Dim Entete1019() As Byte = {&HD3, 0}
-        Dim Dta() As Byte
+        Dim Entete() As Byte = {&HD3, 0}
         Dim Typerec As UShort
         Bcol.AddRange(Ttrame)
         Typerec = 0
@@ -160,16 +159,16 @@ Public Class RTCMdec
                 ' An index past the end of the buffer means the header is not complete yet; the
                 ' catch leaves those bytes for the next call.
                 Try
-                    Entete1019(0) = Bcol(Idx + 3 + 0)
-                    Entete1019(1) = Bcol(Idx + 3 + 1)
+                    Entete(0) = Bcol(Idx + 3 + 0)
+                    Entete(1) = Bcol(Idx + 3 + 1)
                     ' The message number is the top 12 bits of bytes 3-4: 0x3F,0xB0 gives 0x3FB =
                     ' 1019.
-                    Typerec = ByteRoll16(Entete1019, 0, 4)
-                    Entete1019(0) = Bcol(Idx + 1 + 0)
-                    Entete1019(1) = Bcol(Idx + 1 + 1)
+                    Typerec = ByteRoll16(Entete, 0, 4)
+                    Entete(0) = Bcol(Idx + 1 + 0)
+                    Entete(1) = Bcol(Idx + 1 + 1)
                     ' The length is the low 10 bits of bytes 1-2. Adding 6 covers the 3 header and
                     ' 3 CRC bytes, so a 59-byte payload gives Ln = 65.
-                    Ln = ByteRoll16(Entete1019, 6, 6) + 6
+                    Ln = ByteRoll16(Entete, 6, 6) + 6
                 Catch
                     Idx = -1
                     Exit Do
@@ -182,11 +181,11 @@ Public Class RTCMdec
                             Btrame.Clear()
                             Btrame.AddRange(Bcol.GetRange(Idx, Ln))
                             DtaCorrige = Btrame.ToArray
-                            Entete1019(0) = DtaCorrige(4)
-                            Entete1019(1) = DtaCorrige(5)
+                            Entete(0) = DtaCorrige(4)
+                            Entete(1) = DtaCorrige(5)
                             ' The satellite number is the 6 bits after the message number:
                             ' dropping 4 high bits and shifting right 10 gives 0 to 63.
-                            Sv = ByteRoll16(Entete1019, 4, 10)
+                            Sv = ByteRoll16(Entete, 4, 10)
                             If Sv < EphGps.Count Then
                                 EphGps.Item(Sv) = DtaCorrige
                             End If
@@ -194,9 +193,9 @@ Public Class RTCMdec
                             Btrame.Clear()
                             Btrame.AddRange(Bcol.GetRange(Idx, Ln))
                             DtaCorrige = Btrame.ToArray
-                            Entete1019(0) = DtaCorrige(4)
-                            Entete1019(1) = DtaCorrige(5)
-                            Sv = ByteRoll16(Entete1019, 4, 10)
+                            Entete(0) = DtaCorrige(4)
+                            Entete(1) = DtaCorrige(5)
+                            Sv = ByteRoll16(Entete, 4, 10)
                             If Sv < EphGlo.Count Then
                                 EphGlo.Item(Sv) = DtaCorrige
                             End If
@@ -279,23 +278,23 @@ Public Class RTCMdec
         RaiseEvent NewEph(DataOut, StrRpt)
     End Sub
     Private Sub SerialPort1DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs)
-        Dim ResourceText As String, TabRcv() As String
+        Dim RcvText As String, TabRcv() As String
         Dim Sv As Integer
         Dim Dta As String()
         Thread.Sleep(500) 'Pas trop vite, tempo requise
         Try
-            ResourceText = Serial1.ReadExisting()
+            RcvText = Serial1.ReadExisting()
         Catch
             Exit Sub
         End Try
 
-        ResourceText = ResourceText.Replace(vbCr, "")
-        TabRcv = ResourceText.Split(vbLf)
+        RcvText = RcvText.Replace(vbCr, "")
+        TabRcv = RcvText.Split(vbLf)
         Sv = 0
         For Each TheData In TabRcv
-            ResourceText = TheData
-            If ResourceText.Contains("GPGSV") Then
-                Dta = ResourceText.Split(",")
+            RcvText = TheData
+            If RcvText.Contains("GPGSV") Then
+                Dta = RcvText.Split(",")
                 ' Satellite numbers sit at fields 4, 8, 12 and 16. An empty field or one holding
                 ' the checksum fails CInt and is skipped.
                 For I As Integer = 4 To Dta.Length - 1 Step 4
@@ -308,8 +307,8 @@ Public Class RTCMdec
 
                     End Try
                 Next
-            ElseIf ResourceText.Contains("GLGSV") Then
-                Dta = ResourceText.Split(",")
+            ElseIf RcvText.Contains("GLGSV") Then
+                Dta = RcvText.Split(",")
                 For I As Integer = 4 To Dta.Length - 1 Step 4
                     Try
                         ' GLONASS numbers in GSV start at 65, so 65 maps to slot 1. A result
