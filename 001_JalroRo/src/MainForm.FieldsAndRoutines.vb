@@ -297,13 +297,13 @@ Partial Public Class MainForm
     End Function
 
     Private Sub MgtCmd(Cmd As String)
-        Dim Slex() As String
-        Slex = Split(Cmd, ",")
+        Dim Fields() As String
+        Fields = Split(Cmd, ",")
         Dim r As String
-        r = Slex(2)
+        r = Fields(2)
         Select Case r
             Case "OFFCHECK"
-                ChkIP = CBool(Slex(3))
+                ChkIP = CBool(Fields(3))
                 SaveConfig()
             Case "NEWVER"
                 IPM.TestVersion()

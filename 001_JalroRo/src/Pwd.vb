@@ -1,7 +1,7 @@
 Public Class Pwd
 
     Private m_Pstatus As Boolean = False
-    Private q As String = "CHANGE_ME"
+    Private m_Password As String = "CHANGE_ME"
 
     Public ReadOnly Property IsPwd() As Boolean
         Get
@@ -25,7 +25,7 @@ Public Class Pwd
     End Sub
 
     Private Sub Chkpwd()
-        If textBox1.Text = q Then
+        If textBox1.Text = m_Password Then
             m_Pstatus = True
         Else
             m_Pstatus = False

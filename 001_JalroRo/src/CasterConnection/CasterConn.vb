@@ -81,7 +81,7 @@ Class CasterConn
     Function Connect() As Boolean
         Dim intPort As Integer = Integer.Parse(m_Port)
         Dim ipEpt As New IPEndPoint(IPAddress.Parse(m_Ip), intPort)
-        Dim Cbutil As Socket = New Socket(ipEpt.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
+        Dim NewSkt As Socket = New Socket(ipEpt.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
         Dim bfr As Byte() 'buffer
         Dim st As String 'string
         st = "SOURCE " & m_Pwd & " " & m_Mntpoint & vbCrLf & "Source-Agent: GallaraServer1.1.0" & vbCrLf & vbCrLf
@@ -89,25 +89,25 @@ Class CasterConn
         Dim chrono As New System.Diagnostics.Stopwatch
         Try
             'connecting to ip:port 
-            Cbutil.Connect(ipEpt)
+            NewSkt.Connect(ipEpt)
             'Sending mntpt and pass
-            Cbutil.Send(bfr)
+            NewSkt.Send(bfr)
         Catch ex As SocketException
-            Cbutil.Close()
+            NewSkt.Close()
             ConnectionOpen = False
             Return False
         End Try
         chrono.Start()
         '--------- Get Caster reply and require new connection  -----------------------------------------
         ' Only the window's thread pumps its events; a timed retry runs on a pool thread.
-        While (Cbutil.Available < 1) And (chrono.ElapsedMilliseconds <= 5000)
+        While (NewSkt.Available < 1) And (chrono.ElapsedMilliseconds <= 5000)
             If Not Thread.CurrentThread.IsThreadPoolThread Then System.Windows.Forms.Application.DoEvents()
         End While
         chrono.Stop()
-        ReDim bfr(Cbutil.Available - 1)
+        ReDim bfr(NewSkt.Available - 1)
         'Receiving refuse or Ok message; no reply, or a dropped link, counts as a refusal
         Try
-            If bfr.Length > 0 Then Cbutil.Receive(bfr)
+            If bfr.Length > 0 Then NewSkt.Receive(bfr)
         Catch ex As SocketException
         End Try
         ' Any reply containing OK, in any letter case, counts as accepted.
@@ -115,13 +115,13 @@ Class CasterConn
             'sendinitialisation accepted 
             ConnectionOpen = True ' remember connection opening
             If Skt IsNot Nothing Then Skt.Close()
-            Skt = Cbutil ' remember socket
+            Skt = NewSkt ' remember socket
             ' Cleared so a later refusal shows its message again.
             Autoreconntry = False
             Return True ' return accepted reply
         Else
             ConnectionOpen = False ' remember connection closed
-            Cbutil.Close()
+            NewSkt.Close()
             ' No dialog during timed retries, only on a direct connect.
             If Autoreconntry = False Then
                 MsgBox("Connection refused" & vbCrLf & System.Text.Encoding.ASCII.GetString(bfr), MsgBoxStyle.Critical, Pname)

@@ -43,7 +43,6 @@ Friend Class IPmail
     Function GetPrivateIP() As String
         Dim Theip As String = ""
         Dim Address() As IPAddress
-        Dim Hostnm As String = ""
 
         Address = Dns.GetHostAddresses(Dns.GetHostName)
         For Each Ipadd As IPAddress In Address
@@ -52,7 +51,6 @@ Friend Class IPmail
                 Theip = Ipadd.ToString
             End If
         Next
-        Hostnm = Dns.GetHostName
         Return Theip
     End Function
 
