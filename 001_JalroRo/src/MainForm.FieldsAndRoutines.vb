@@ -144,16 +144,16 @@ Partial Public Class MainForm
     End Function
 
     Private Function BtnTitle() As Boolean
-        Dim Lastlic1 As String
-        Lastlic1 = Application.StartupPath & "\UtExCfg.UTI"
+        Dim PathUtExcfg As String
+        PathUtExcfg = Application.StartupPath & "\UtExCfg.UTI"
         Dim Fd As FileStream
         Dim Sr As StreamReader
         Dim line As String
         Dim Arrst() As String
         Dim Arin() As String
         Dim Rx As Integer
-        If File.Exists(Lastlic1) Then
-            Fd = New FileStream(Lastlic1, FileMode.Open, FileAccess.Read)
+        If File.Exists(PathUtExcfg) Then
+            Fd = New FileStream(PathUtExcfg, FileMode.Open, FileAccess.Read)
             Sr = New StreamReader(Fd)
             line = Sr.ReadLine
             Sr.Close()
